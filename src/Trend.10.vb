@@ -490,7 +490,7 @@ Partial Public Class Trend
 
     '设置XMove模式的网格
     Private Sub DrawXMoveGrid(ByVal g As Graphics)
-        If m_GridStyle = GridStyle.None Then
+        If m_GridStyle = TREND_LINESTYLE.TREND_LINESTYLE_NONE Then
             Exit Sub
         End If
 
@@ -517,15 +517,15 @@ Partial Public Class Trend
         End If
         n_GridPen = New Pen(m_GridColor)
         Select Case m_GridStyle
-            Case GridStyle.Solid
+            Case TREND_LINESTYLE.TREND_LINESTYLE_SOLID
                 n_GridPen.DashStyle = Drawing2D.DashStyle.Solid
-            Case GridStyle.Dot
+            Case TREND_LINESTYLE.TREND_LINESTYLE_DOT
                 n_GridPen.DashStyle = Drawing2D.DashStyle.Dot
-            Case GridStyle.DashDotDot
+            Case TREND_LINESTYLE.TREND_LINESTYLE_DASHDOTDOT
                 n_GridPen.DashStyle = Drawing2D.DashStyle.DashDotDot
-            Case GridStyle.DashDot
+            Case TREND_LINESTYLE.TREND_LINESTYLE_DASHDOT
                 n_GridPen.DashStyle = Drawing2D.DashStyle.DashDot
-            Case GridStyle.Dash
+            Case TREND_LINESTYLE.TREND_LINESTYLE_DASH
                 n_GridPen.DashStyle = Drawing2D.DashStyle.Dash
         End Select
 
@@ -723,7 +723,7 @@ Partial Public Class Trend
         ' Being Static, this value is kept between calls and between paints of this control.
         Static nStaticHorLabelWidth As Integer  '每次垂直打印刻度值所占的最大值,主要用于设置Y轴标题的位置 
 
-        If m_XDataType = Trend.XDataType.Value Then
+        If m_XDataType = Trend.enumXDataType.NORMAL Then
             ' Any of the letters y, m, d, h or s in the format sends the value through
             ' DoubleToDate and a date format. Every other format goes through Format as a
             ' number.
@@ -772,7 +772,7 @@ Partial Public Class Trend
             End If
         End If
 
-        If m_XDataType = Trend.XDataType.Value Then
+        If m_XDataType = Trend.enumXDataType.NORMAL Then
             Dim n_SolidBrush As SolidBrush
             n_SolidBrush = New SolidBrush(m_XLabelColor)
             g.DrawString(n_LabelStr, m_XLabelFont, n_SolidBrush, rcLabel.Left, rcLabel.Top)

@@ -430,7 +430,7 @@ Partial Public Class Trend
                                 ' tracks measure from the top, horizontal ones from the right
                                 ' edge. Example: top 50, height 200, StartPos 0.25 and StopPos
                                 ' 0.75 give 100 to 200. The swap makes either order work.
-                                If m_Orientation = Orientation.ORI_VER Then
+                                If m_Orientation = TrendOrientation.Vertical Then
                                     nTop = mi_TrackRect.Top + CInt(.StartPos * mi_TrackRect.Height)
                                     nBottom = mi_TrackRect.Top + CInt(.StopPos * mi_TrackRect.Height)
                                     If nTop > nBottom Then Swap(nTop, nBottom)
@@ -473,7 +473,7 @@ Partial Public Class Trend
                                     mi_LabelRect.Width = mi_Vlen
                                     mi_LabelRect.Height = mi_StrLen
 
-                                    If m_Orientation = Orientation.ORI_VER Then
+                                    If m_Orientation = TrendOrientation.Vertical Then
                                         ' The first label's width is the alignment reference.
                                         ' LB_ALIGRIGHT puts every label at the same X, one
                                         ' first-label width from the tics. LB_ALIGLEFT ends
@@ -616,7 +616,7 @@ Partial Public Class Trend
             ' when at least one track exists.
             mi_TrackRect = m_Tracks(m_Tracks.Count - 1).Rect
 
-            If m_Orientation = Orientation.ORI_VER Then
+            If m_Orientation = TrendOrientation.Vertical Then
                 ' Vertical orientation puts the X labels under the last track. Horizontal
                 ' orientation puts them to its left, spaced along its height.
                 mi_LabelRect.Y = mi_TrackRect.Bottom + m_Tracks(m_Tracks.Count - 1).XTicOffset + 10 + m_XLabelOffset
@@ -682,7 +682,7 @@ Partial Public Class Trend
         mi_DeltaX = mi_XDisplayMax - mi_XDisplayMin
         myRect = m_Tracks(m_ClickTrackID).Rect
 
-        If m_Orientation = Orientation.ORI_VER Then
+        If m_Orientation = TrendOrientation.Vertical Then
             ' Example: range 0..100, track Left 0, Width 200, X 150, offset 0. The maximum is
             ' 100 - 100 * 50 / 200 = 75, so a window 20 wide becomes 55..75.
             If m_Direction = BS_Direction.BS_DRI_FORWARD Then
@@ -706,7 +706,7 @@ Partial Public Class Trend
         If mi_XDisplayMax > mi_XMax Then mi_XDisplayMax = mi_XMax
 
         mi_XDisplayMin = mi_XDisplayMax - mi_DeltaX
-        Call selvenoRedrawDynamic()
+        Call cstRedrawDynamic()
     End Sub
 
     ''' <summary>
@@ -716,7 +716,7 @@ Partial Public Class Trend
     Private Function GetBetweenXSliders(ByVal X As Integer, ByVal Y As Integer) As Integer
         GetBetweenXSliders = -1
 
-        If m_Orientation = Orientation.ORI_VER Then
+        If m_Orientation = TrendOrientation.Vertical Then
             If (X > mi_rcLeftSld.Left + mi_rcLeftSld.Width / 2) And (X < mi_rcRightSld.Left + mi_rcRightSld.Width / 2) And
                (Y > mi_rcLeftSld.Top) And (Y < mi_rcLeftSld.Top + mi_rcLeftSld.Height) Then
                 GetBetweenXSliders = 1
@@ -742,7 +742,7 @@ Partial Public Class Trend
         mi_YTwoSldTrackID = -1
         mi_YTwoSldScaleID = -1
 
-        If m_Orientation = Orientation.ORI_VER Then
+        If m_Orientation = TrendOrientation.Vertical Then
             For i = 0 To m_Tracks.Count - 1
                 For n = 0 To m_Tracks(i).Scales.Count - 1
                     bScal = m_Tracks(i).Scales(n)
@@ -791,7 +791,7 @@ LText:
         ' laid out, rather than on the clicked track.
         myRect = m_Tracks(m_Tracks.Count - 1).Rect
 
-        If m_Orientation = Orientation.ORI_VER Then
+        If m_Orientation = TrendOrientation.Vertical Then
             If m_Direction = BS_Direction.BS_DRI_FORWARD Then
                 'calculate track cursor x value based upon x xlider
                 mi_XDisplayMax = mi_XMax - (mi_XMax - mi_XMin) * (myRect.Right - X - mi_TwoSldDeltaX) / myRect.Width
@@ -810,7 +810,7 @@ LText:
         If mi_XDisplayMax > mi_XMax Then mi_XDisplayMax = mi_XMax
 
         mi_XDisplayMin = mi_XDisplayMax - mi_DeltaX
-        Call selvenoRedrawDynamic()
+        Call cstRedrawDynamic()
     End Sub
 
 

@@ -131,7 +131,7 @@ Partial Public Class Trend
                mi_XDisplayMax = NewPos
            End If
 
-           selvenoRedrawDynamic()
+           cstRedrawDynamic()
        End Sub
 #End Region
 
@@ -185,7 +185,7 @@ Partial Public Class Trend
                mi_XDisplayMin = NewPos
            End If
 
-           selvenoRedrawDynamic()
+           cstRedrawDynamic()
        End Sub
 #End Region
 
@@ -642,7 +642,7 @@ lblFind:
            GetCursorX(mi_DataCursorPosX, mi_DataCursorPosY)
 
            ' The event is raised after GetCursorX has run on the clamped position.
-           RaiseEvent selvenoDataCursorChanged(m_DataCursorX)
+           RaiseEvent cstDataCursorChanged(m_DataCursorX)
 
            'add the refresh draw for displaying value in cursor window
            ShowDataCursorImage()

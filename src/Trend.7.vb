@@ -202,7 +202,7 @@ Partial Public Class Trend
             If nCurOffset > m_BufferSize - 1 Then nCurOffset = nCurOffset - m_BufferSize
 
             If i > mi_MinBufIndex Then
-                If m_XDataType = XDataType.LINE Then
+                If m_XDataType = enumXDataType.NORMAL Then
                     nData = mi_XDataBuf(nCurOffset, nVarID)
                 Else
                     nData = MyLog10(mi_XDataBuf(nCurOffset, nVarID))
@@ -224,7 +224,7 @@ Partial Public Class Trend
 
             nCurOffset1 = mi_BufOffset + i
             If nCurOffset1 > m_BufferSize - 1 Then nCurOffset1 = nCurOffset1 - m_BufferSize
-            If m_XDataType = XDataType.LINE Then
+            If m_XDataType = enumXDataType.NORMAL Then
                 nNext = mi_XDataBuf(nCurOffset1, nVarID)
             Else
                 nNext = MyLog10(mi_XDataBuf(nCurOffset1, nVarID))

@@ -1053,7 +1053,7 @@ Partial Public Class Trend
         For Each tmpTrack In m_Tracks
             ' A single border takes 2 pixels off the left and top of the client area and 1 off
             ' the right and bottom.
-            If m_TrackBorder = BorderStyle.eSingle Then
+            If m_TrackBorder = Windows.Forms.BorderStyle.FixedSingle Then
                 tmpRectangle = tmpTrack.Rect
                 tmpRectangle.X = tmpRectangle.X + 2
                 tmpRectangle.Width = tmpRectangle.Width - 3

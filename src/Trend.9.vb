@@ -467,13 +467,13 @@ ErrHand:
     End Function
 
     ''' <summary>
-    ''' True copies the public X values into the mi_ fields. For types above dtNormal it takes
+    ''' True copies the public X values into the mi_ fields. For types above TREND_DATA_LINEAR it takes
     ''' log10, so the pixel mapping stays linear; for example, 1000 becomes 3. False writes the
     ''' values back with 10^, so 3 becomes 1000 again.
     ''' </summary>
     Private Sub X_Convert(ByVal nFlag As Boolean)
         If nFlag = True Then    'Convert only if needed
-            If m_XDataType > ValueType.dtNormal Then
+            If m_XDataType > TREND_DATATYPE.TREND_DATA_LINEAR Then
                 mi_XMax = MyLog10(m_XMax)
                 mi_XMin = MyLog10(m_XMin)
                 mi_XDisplayMax = MyLog10(m_XDisplayMax)
@@ -488,7 +488,7 @@ ErrHand:
                 mi_DataCursorX = (m_DataCursorX)
             End If
         Else    'Convert back
-            If m_XDataType > ValueType.dtNormal Then
+            If m_XDataType > TREND_DATATYPE.TREND_DATA_LINEAR Then
                 m_XMax = 10 ^ mi_XMax
                 m_XMin = 10 ^ mi_XMin
                 m_XDisplayMax = 10 ^ mi_XDisplayMax
@@ -515,7 +515,7 @@ ErrHand:
     Private Sub Y_Convert(ByRef objRef As ScaleItem, ByVal Flag As Boolean)
         With objRef
             If Flag Then    'Convert only if needed
-                If .DataType > ValueType.dtNormal Then
+                If .DataType > TREND_DATATYPE.TREND_DATA_LINEAR Then
 
 
                     mi_YMax = MyLog10(.Max)
@@ -532,7 +532,7 @@ ErrHand:
 
                 End If
             Else
-                If .DataType > ValueType.dtNormal Then
+                If .DataType > TREND_DATATYPE.TREND_DATA_LINEAR Then
 
                     .Max = 10 ^ (mi_YMax)
                     .Min = 10 ^ (mi_YMin)
@@ -584,7 +584,7 @@ ErrHand:
                     ck.ScaleID = 0
                 End If
 
-                If m_XDataType = ValueType.dtNormal Then
+                If m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                     fm = ck.XValue
                 Else
                     fm = MyLog10(ck.XValue)

@@ -15,7 +15,7 @@ Imports TALSALIA.Win.TrendComponent.Design
 
 <LicenseProvider(GetType(CSTINCLicenseProvider))> _
 <DefaultProperty("Value")> _
-<DefaultEvent("selvenoDataCursorChanged")> _
+<DefaultEvent("cstDataCursorChanged")> _
 <Designer(GetType(TrendDesigner))> _
 <Editor(GetType(TrendComponentEditor), GetType(System.ComponentModel.ComponentEditor))> _
 Partial Public Class Trend
@@ -408,12 +408,12 @@ Partial Public Class Trend
 #Region "Trend Events"
 
     ''' <summary>
-    ''' The DefaultEvent attribute on the class names this event as a string, so a rename must
-    ''' change both.
+    ''' These take the delegate types of the cst* events in Trend.12.vb, which Trend raises and
+    ''' the DefaultEvent attribute on the class names.
     ''' </summary>
-    Public Event selvenoDataCursorChanged As selvenoDataCursorChangedEventHandler
-    Public Event selvenoTrackResized As selvenoTrackResizedEventHandler
-    Public Event selvenoPan As selvenoPanEventHandler
+    Public Event selvenoDataCursorChanged As cstDataCursorChangedEventHandler
+    Public Event selvenoTrackResized As cstTrackResizedEventHandler
+    Public Event selvenoPan As cstPanEventHandler
 
 #End Region
 
