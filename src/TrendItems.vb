@@ -77,14 +77,15 @@ Public Class VarItem
     Friend m_IsBufferFull As Boolean
     Friend m_tmpIsBufferFull As Boolean
     Friend m_tmpLastX As Double
-    Friend m_StatMin As Double
-    Friend m_StatMax As Double
-    Friend m_StatAvg As Double
-    Friend m_StatMinToX As Double
-    Friend m_StatMaxToX As Double
-    Friend m_StatVisibleMin As Double
-    Friend m_StatVisibleMax As Double
-    Friend m_StatVisibleAvg As Double
+    ' The statistics that StatEnabled keeps, over all data and over the shown window.
+    Public m_StatMin As Double
+    Public m_StatMax As Double
+    Public m_StatAvg As Double
+    Public m_StatMinToX As Double
+    Public m_StatMaxToX As Double
+    Public m_StatVisibleMin As Double
+    Public m_StatVisibleMax As Double
+    Public m_StatVisibleAvg As Double
 
     ' The number of points held, the highest 1-based position the buffer accessors take.
     Friend ReadOnly Property CurrentBufIndex As Integer

@@ -31,6 +31,25 @@ Friend Module TrendHelper
         Return oTrend
     End Function
 
+    Friend Function Field(ByVal oTrend As Trend, ByVal sName As String) As Object
+        Return GetType(Trend).GetField(sName, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oTrend)
+    End Function
+
+    ' The number of pixels of the colour inside rc of the Trend's image.
+    Friend Function CountColor(ByVal oTrend As Trend, ByVal rc As Rectangle, ByVal c As Color) As Integer
+        Dim bm As Bitmap = oTrend.Image, n As Integer
+        For x As Integer = Math.Max(rc.Left, 0) To Math.Min(rc.Right, bm.Width - 1)
+            For y As Integer = Math.Max(rc.Top, 0) To Math.Min(rc.Bottom, bm.Height - 1)
+                If bm.GetPixel(x, y).ToArgb() = c.ToArgb() Then n += 1
+            Next
+        Next
+        Return n
+    End Function
+
+    Friend Sub Mouse(ByVal oTrend As Trend, ByVal sEvent As String, ByVal nButton As MouseButtons, ByVal X As Integer, ByVal Y As Integer)
+        Invoke(oTrend, "OnMouse" & sEvent, New MouseEventArgs(nButton, 1, X, Y, 0))
+    End Sub
+
     ' Calls a private member of Trend, as the control's own events and drawing do.
     Friend Function Invoke(ByVal oTrend As Trend, ByVal sName As String, ParamArray args() As Object) As Object
         Return GetType(Trend).GetMethod(sName, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(oTrend, args)

@@ -3,8 +3,8 @@
 # display. Ends with a line "N passed, N failed"; fails when a test fails or none ran.
 set -uo pipefail
 cd "$(dirname "$0")/.."
-dotnet build examples/TrendExample.vbproj -nologo -v:q || exit 1
-dotnet build tests/TrendTests.vbproj -nologo -v:q || exit 1
+dotnet build examples/TrendExample.vbproj -nologo -v:q -clp:ErrorsOnly || exit 1
+dotnet build tests/TrendTests.vbproj -nologo -v:q -clp:ErrorsOnly || exit 1
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 out=$(mktemp)
 xvfb-run -a mono "$runner" tests/bin/Debug/net48/TrendTests.dll 2>&1 | tee "$out"
