@@ -96,7 +96,21 @@ Public Class VarItem
     End Property
 End Class
 
+' The fill, border, shadow and picture that DrawMarkPath and DrawLegendPath draw a shape with.
+Public MustInherit Class FilledItem
+    Public Property BorderColor As Color = Color.Black
+    Public Property BorderWidth As Integer = 1
+    Public Property FillStartColor As Color = Color.Blue
+    Public Property FillEndColor As Color = Color.Blue
+    Public Property GradientMode As Integer = 0
+    Public Property ShadowWidth As Integer = 0
+    Public Property Picture As Image
+    Public Property PictureTransparent As Boolean = False
+    Public Property PictureTransColor As Color = Color.White
+End Class
+
 Public Class MarkItem
+    Inherits FilledItem
     Public Property TrackID As Integer = 0
     Public Property ScaleID As Integer = 0
     Public Property XValue As Double = 0
@@ -108,18 +122,10 @@ Public Class MarkItem
     Public Property Width As Integer = 10
     Public Property Height As Integer = 10
     Public Property Shape As MarkShape = MarkShape.Rectangle
-    Public Property BorderColor As Color = Color.Black
-    Public Property BorderWidth As Integer = 1
-    Public Property FillStartColor As Color = Color.Red
-    Public Property FillEndColor As Color = Color.Red
-    Public Property GradientMode As Integer = 0
-    Public Property ShadowWidth As Integer = 0
-    Public Property Picture As Image
-    Public Property PictureTransparent As Boolean = False
-    Public Property PictureTransColor As Color = Color.White
 End Class
 
 Public Class LegendItem
+    Inherits FilledItem
     ' X and Y are fractions of the control size; Width and Height are pixels.
     Public Property X As Double = 0
     Public Property Y As Double = 0
@@ -131,15 +137,6 @@ Public Class LegendItem
     Public Property TextAlign As Integer = 0
     Public Property TextXOffset As Integer = 0
     Public Property TextYOffset As Integer = 0
-    Public Property BorderColor As Color = Color.Black
-    Public Property BorderWidth As Integer = 1
-    Public Property FillStartColor As Color = Color.Blue
-    Public Property FillEndColor As Color = Color.Blue
-    Public Property GradientMode As Integer = 0
-    Public Property ShadowWidth As Integer = 0
-    Public Property Picture As Image
-    Public Property PictureTransparent As Boolean = False
-    Public Property PictureTransColor As Color = Color.White
 End Class
 
 Public Class CaptionItem

@@ -120,12 +120,16 @@ Public Class InteractionTests
         Dim nHeard As New List(Of Double)
         AddHandler t.cstDataCursorChanged, Sub(x) nHeard.Add(x)
         Assert.Equal(0.0, t.cstCursorValue(0))
+        t.GraphicSmooth = 0
         t.DataCursorMode = 1
         Dim rc As Rectangle = t.Tracks(0).ClientRect
         Mouse(t, "Down", MouseButtons.Left, XPixel(t, 7.5), rc.Top + 20)
         Assert.Equal(7.5, t.DataCursorX, 1)
         Assert.Equal(5 * t.DataCursorX, t.cstCursorValue(0), 6)
         Assert.Equal(0.0, t.cstCursorValue(4))
+        ' The line and its value window are drawn.
+        Assert.True(CountColor(t, rc, Color.SpringGreen) > 0)
+        Assert.True(CountColor(t, New Rectangle(0, 0, t.Width, t.Height), Color.LightYellow) > 0)
         t.DataCursorMode = 2
         Mouse(t, "Move", MouseButtons.Left, XPixel(t, 9.2), rc.Top + 20)
         Assert.Equal(9.0, t.DataCursorX)
