@@ -25,6 +25,8 @@ Public Class DrawTests
         t.XBands.Add(New BandItem With {.TrackID = 1, .XStart = 2, .XStop = 4, .FillStartColor = Color.Khaki, .FillEndColor = Color.Khaki})
         t.Annotations.Add(New AnnotationItem With {.TrackID = 0, .XValue = 3, .YValue = 80, .Text = "Note", .TextColor = Color.White, .BackFillStartColor = Color.Navy, .BackFillEndColor = Color.Navy})
         t.Marks.Add(New MarkItem With {.TrackID = 1, .XValue = 12, .YValue = 50, .Shape = MarkShape.Diamond, .FillStartColor = Color.Teal, .FillEndColor = Color.Teal})
+        ' An out-of-range track falls back to track 0.
+        t.Annotations.Add(New AnnotationItem With {.TrackID = 9, .XValue = 5, .YValue = 50, .Text = "Moved"})
         t.DigitalStyle = 1
         t.BorderWidth = 5
         t.BorderColor = Color.SaddleBrown
@@ -40,7 +42,6 @@ Public Class DrawTests
                 t.Orientation = nOrientation
                 t.DisplayMode = nMode
                 t.cstRedraw()
-                t.Image.Save($"/tmp/draw{nOrientation}{nMode}.png")
                 Dim rcAll As New Rectangle(0, 0, t.Width, t.Height)
                 ' VShowXYDataSingle has no candlestick branch, so candles show only when horizontal.
                 For i As Integer = 0 To 4 - nOrientation
@@ -51,6 +52,7 @@ Public Class DrawTests
                 Next
             Next
         Next
+        Assert.Equal(0, t.Annotations(1).TrackID)
     End Sub
 
     <Fact>

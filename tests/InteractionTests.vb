@@ -92,6 +92,11 @@ Public Class InteractionTests
         Mouse(t, "Move", MouseButtons.Left, pt.X, rc.Top + rc.Height \ 4)
         Assert.Equal(50.0, oScale.DisplayMax - oScale.DisplayMin, 6)
         Assert.Equal(100.0, oScale.DisplayMax, 0)
+        ' A hidden slider cannot be dragged.
+        oScale.SliderVisible = False
+        Mouse(t, "Down", MouseButtons.Left, pt.X, rc.Top)
+        Mouse(t, "Move", MouseButtons.Left, pt.X, rc.Bottom)
+        Assert.Equal(100.0, oScale.DisplayMax, 0)
     End Sub
 
     <Fact>
