@@ -911,6 +911,9 @@ Partial Public Class Trend
         tmpXRange = mi_XDisplayMax - mi_XDisplayMin
 
         tmpTrackRect = m_Tracks(m_Tracks.Count - 1).Rect
+        ' Data fed before the first paint finds the tracks and sliders not yet laid out; they are
+        ' laid out here as a paint would, or the window below would divide by a zero width.
+        If tmpTrackRect.IsEmpty Then ResizeFunction() : tmpTrackRect = m_Tracks(m_Tracks.Count - 1).Rect
 
         If m_Orientation = XAxisDirection.eHorizontal Then
             If m_Direction = XTickDirection.eToLeft Then

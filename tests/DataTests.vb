@@ -52,6 +52,24 @@ Public Class DataTests
     End Sub
 
     <Fact>
+    Public Sub DataFedBeforeTheFirstPaintIsShown()
+        Dim t As Trend = NewTrend()
+        Dim oTrack As New TrackItem
+        oTrack.Scales.Add(New ScaleItem)
+        t.Tracks.Add(oTrack)
+        t.Vars.Add(New VarItem With {.LineColor = Color.Red})
+        t.GraphicSmooth = 0
+        t.cstAllocateBuffer()
+        t.cstAddYArray(0, {10.0, 50.0, 90.0})
+        Dim frm As New Form With {.ClientSize = t.Size}
+        frm.Controls.Add(t)
+        frm.Show()
+        t.cstRedraw()
+        Assert.Equal({0.0, 20.0}, {t.XDisplayMin, t.XDisplayMax})
+        Assert.True(CountColor(t, oTrack.ClientRect, Color.Red) > 0)
+    End Sub
+
+    <Fact>
     Public Sub BadVarIDsAndPositionsAreRefused()
         Dim t As Trend = TrendWithVars(1)
         Dim X, Y As Double
