@@ -449,6 +449,8 @@ L0:
         ' Only data cursor mode 2 answers keys; in other modes the mouse alone moves the
         ' cursor.
         If m_DataCursorMode <> 2 Then Exit Sub
+        ' Feeding and the sliders move only the mi_ window; the keys page from the one shown.
+        X_Convert(False)
 
         Select Case e.KeyCode
             Case Keys.Left, Keys.Up

@@ -723,6 +723,7 @@ Partial Public Class Trend
                 ' so a live buffer larger than the snapshot makes the copy fail.
                 ReDim mi_tmpYDataBuf(m_BufferSize - 1, m_Vars.Count - 1)
                 ReDim mi_tmpXDataBuf(m_BufferSize - 1, m_Vars.Count - 1)
+                ReDim mi_tmpCandleXDateBuf(m_BufferSize - 1, m_Vars.Count - 1)
                 ReDim mi_tmpCandleOpenBuf(m_BufferSize - 1, m_Vars.Count - 1)
                 ReDim mi_tmpCandleCloseBuf(m_BufferSize - 1, m_Vars.Count - 1)
                 ReDim mi_tmpCandleMaxBuf(m_BufferSize - 1, m_Vars.Count - 1)
@@ -731,6 +732,7 @@ Partial Public Class Trend
                 Array.Copy(mi_YDataBuf, mi_tmpYDataBuf, mi_YDataBuf.Length)
                 Array.Copy(mi_XDataBuf, mi_tmpXDataBuf, mi_XDataBuf.Length)
 
+                Array.Copy(mi_CandleXDateBuf, mi_tmpCandleXDateBuf, mi_CandleXDateBuf.Length)
                 Array.Copy(mi_CandleOpenBuf, mi_tmpCandleOpenBuf, mi_CandleOpenBuf.Length)
                 Array.Copy(mi_CandleCloseBuf, mi_tmpCandleCloseBuf, mi_CandleCloseBuf.Length)
                 Array.Copy(mi_CandleMaxBuf, mi_tmpCandleMaxBuf, mi_CandleMaxBuf.Length)
@@ -755,6 +757,7 @@ Partial Public Class Trend
                 Array.Copy(mi_tmpYDataBuf, mi_YDataBuf, mi_tmpYDataBuf.Length)
                 Array.Copy(mi_tmpXDataBuf, mi_XDataBuf, mi_tmpXDataBuf.Length)
 
+                Array.Copy(mi_tmpCandleXDateBuf, mi_CandleXDateBuf, mi_tmpCandleXDateBuf.Length)
                 Array.Copy(mi_tmpCandleOpenBuf, mi_CandleOpenBuf, mi_tmpCandleOpenBuf.Length)
                 Array.Copy(mi_tmpCandleCloseBuf, mi_CandleCloseBuf, mi_tmpCandleCloseBuf.Length)
                 Array.Copy(mi_tmpCandleMaxBuf, mi_CandleMaxBuf, mi_tmpCandleMaxBuf.Length)

@@ -779,7 +779,8 @@ OONERR:
                 If Not (mi_YDataBuf Is Nothing) Then
 
                     ' Visible statistics are recomputed on every paint, after drawing, over
-                    ' m_XDisplayMin to m_XDisplayMax.
+                    ' m_XDisplayMin to m_XDisplayMax, brought up to date from the shown window first.
+                    X_Convert(False)
                     For ff = 0 To m_Vars.Count - 1
                         GetVisibleStatistic(ff, m_XDisplayMin, m_XDisplayMax)
                     Next ff

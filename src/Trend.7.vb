@@ -76,7 +76,7 @@ Partial Public Class Trend
 
         ' Nothing is drawn for a track without scales, a variable with no buffered samples, or
         ' a hidden variable.
-        If (m_Tracks.Item(m_Vars.Item(nVarID).TrackID).Scales.Count = 0) Then Exit Sub
+        If (m_Tracks.Item(Math.Min(m_Vars.Item(nVarID).TrackID, m_Tracks.Count - 1)).Scales.Count = 0) Then Exit Sub
         If (m_Vars.Item(nVarID).m_BufIndex = 0) Then Exit Sub
         If (m_Vars.Item(nVarID).Visible = False) Then Exit Sub
 

@@ -54,7 +54,7 @@ Partial Public Class Trend
 
         ' Nothing is drawn without a scale on the track, with an empty buffer, or for a hidden
         ' variable.
-        If m_Tracks(m_Vars(nVarID).TrackID).Scales.Count = 0 Then
+        If m_Tracks(Math.Min(m_Vars(nVarID).TrackID, m_Tracks.Count - 1)).Scales.Count = 0 Then
             Exit Sub
         End If
 

@@ -145,5 +145,39 @@ Public Class DataTests
         Dim v As VarItem = t.Vars(0)
         Assert.Equal({2.0, 8.0, 5.0, 3.0, 2.0}, {v.m_StatMin, v.m_StatMax, v.m_StatAvg, v.m_StatMinToX, v.m_StatMaxToX})
         Assert.Equal({2.0, 8.0, 16.0 / 3}, {v.m_StatVisibleMin, v.m_StatVisibleMax, v.m_StatVisibleAvg})
+        ' The window that follows live data counts, with nothing reading XDisplayMin first.
+        t = TrendWithVars(1, 40)
+        t.StatEnabled = True
+        For i As Integer = 1 To 30
+            t.cstAddY(0, i)
+        Next
+        t.cstRedraw()
+        v = t.Vars(0)
+        Assert.Equal({10.0, 30.0, 20.0}, {v.m_StatVisibleMin, v.m_StatVisibleMax, v.m_StatVisibleAvg})
+    End Sub
+
+    <Fact>
+    Public Sub DataFedWhilePausedAppearsOnResume()
+        Dim t As Trend = TrendWithVars(2, 10)
+        t.Vars(1).GraphType = GraphType.CANDLEBAR
+        Dim d0 As Date = #1/2/2026#
+        For i As Integer = 1 To 4
+            t.cstAddY(0, i)
+            t.cstAddYCandleData(1, d0.AddDays(i), i, i + 1, i + 2, i - 1)
+        Next
+        t.Pause = True
+        Assert.Equal(1, t.cstAddY(0, 5))
+        Assert.Equal(1, t.cstAddYCandleData(1, d0.AddDays(5), 5, 6, 7, 4))
+        Assert.Equal(1, t.cstAddYCandleData(1, d0.AddDays(6), 6, 7, 8, 5))
+        Dim X, Y, O, C, H, L As Double, D As Date
+        Assert.Equal(0, t.cstGetXYValueFromBuf(0, 5, X, Y))
+        t.Pause = False
+        Assert.Equal({5.0, 5.0}, Read(t, 0, 5))
+        t.cstAddYCandleData(1, d0.AddDays(7), 7, 8, 9, 6)
+        For i As Integer = 5 To 7
+            Assert.Equal(1, t.cstGetCandleXYValueFromBuf(1, i, X, D, O, C, H, L))
+            Assert.Equal(New Double() {i, i}, {X, O})
+            Assert.Equal(d0.AddDays(i), D)
+        Next
     End Sub
 End Class

@@ -56,6 +56,31 @@ Public Class DrawTests
     End Sub
 
     <Fact>
+    Public Sub AVariableOnAMissingTrackFallsBackToTheLastTrack()
+        Dim t As Trend = ShownTrend(2)
+        t.GraphicSmooth = 0
+        t.Tracks(0).StopPos = 0.45
+        t.Tracks(1).StartPos = 0.55
+        For i As Integer = 0 To 2
+            t.Vars.Add(New VarItem With {.LineColor = LineColors(i)})
+        Next
+        t.Vars(1).TrackID = 7
+        t.cstAllocateBuffer()
+        For n As Integer = 1 To 10
+            For i As Integer = 0 To 2
+                t.cstAddY(i, 5 * n + 20 * i)
+            Next
+        Next
+        For Each nOrientation As Integer In {0, 1}
+            t.Orientation = nOrientation
+            t.cstRedraw()
+            For i As Integer = 0 To 2
+                Assert.True(CountColor(t, t.Tracks(If(i = 1, 1, 0)).ClientRect, LineColors(i)) > 0, $"var {i} in orientation {nOrientation}")
+            Next
+        Next
+    End Sub
+
+    <Fact>
     Public Sub TheGlassEffectLightensTheTop()
         Dim t As Trend = FullTrend()
         t.cstRedraw()

@@ -11,10 +11,10 @@ Public Class InteractionTests
         Return t
     End Function
 
-    ' The pixel of X value v along the last track.
-    Private Function XPixel(ByVal t As Trend, ByVal v As Double) As Integer
+    ' The pixel of X value v along the last track, or along the slider bar when nRange is XMax.
+    Private Function XPixel(ByVal t As Trend, ByVal v As Double, Optional ByVal nRange As Double = 20) As Integer
         Dim rc As Rectangle = t.Tracks(t.Tracks.Count - 1).Rect
-        Return CInt(rc.Left + rc.Width * v / 20)
+        Return CInt(rc.Left + rc.Width * v / nRange)
     End Function
 
     Private Function Centre(ByVal rc As Rectangle) As Point
@@ -74,6 +74,22 @@ Public Class InteractionTests
         Assert.Equal({0.0, 10.0}, {t.XDisplayMin, t.XDisplayMax})
         Invoke(t, "OnKeyDown", New KeyEventArgs(Keys.PageDown))
         Assert.Equal({10.0, 20.0}, {t.XDisplayMin, t.XDisplayMax})
+        ' Feeding and the sliders move the shown window; the keys start from it, unread.
+        For i As Integer = 21 To 40
+            t.cstAddY(0, 5 * i)
+        Next
+        Mouse(t, "Down", MouseButtons.Left, XPixel(t, 15), rc.Top + 20)
+        Invoke(t, "OnKeyDown", New KeyEventArgs(Keys.PageUp))
+        Assert.Equal({20.0, 30.0}, {t.XDisplayMin, t.XDisplayMax})
+        Dim pt As Point = Centre(CType(Field(t, "mi_rcLeftSld"), Rectangle))
+        Mouse(t, "Down", MouseButtons.Left, XPixel(t, 25, 40), pt.Y)
+        Mouse(t, "Move", MouseButtons.Left, XPixel(t, 30, 40), pt.Y)
+        Mouse(t, "Up", MouseButtons.Left, XPixel(t, 30, 40), pt.Y)
+        Mouse(t, "Down", MouseButtons.Left, XPixel(t, 5), rc.Top + 20)
+        Invoke(t, "OnKeyDown", New KeyEventArgs(Keys.End))
+        Assert.InRange(t.DataCursorX, 34, 35)
+        Invoke(t, "OnKeyDown", New KeyEventArgs(Keys.PageUp))
+        Assert.Equal(15.0, t.XDisplayMin, 0)
     End Sub
 
     <Fact>
