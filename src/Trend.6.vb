@@ -779,11 +779,13 @@ OONERR:
                 If Not (mi_YDataBuf Is Nothing) Then
 
                     ' Visible statistics are recomputed on every paint, after drawing, over
-                    ' m_XDisplayMin to m_XDisplayMax, brought up to date from the shown window first.
+                    ' m_XDisplayMin to m_XDisplayMax, brought up to date from the shown window first
+                    ' and converted back after, so that a paint leaves the X fields as it found them.
                     X_Convert(False)
                     For ff = 0 To m_Vars.Count - 1
                         GetVisibleStatistic(ff, m_XDisplayMin, m_XDisplayMax)
                     Next ff
+                    X_Convert(True)
 
                 End If
 
