@@ -515,19 +515,7 @@ Partial Public Class Trend
             '当坐标最大值刚好是主刻度大小的整数倍,dCurValue==mi_XDisplayMax,所以要修正此时的dCurValue值 
             dCurValue = mi_XDisplayMax
         End If
-        n_GridPen = New Pen(m_GridColor)
-        Select Case m_GridStyle
-            Case TREND_LINESTYLE.TREND_LINESTYLE_SOLID
-                n_GridPen.DashStyle = Drawing2D.DashStyle.Solid
-            Case TREND_LINESTYLE.TREND_LINESTYLE_DOT
-                n_GridPen.DashStyle = Drawing2D.DashStyle.Dot
-            Case TREND_LINESTYLE.TREND_LINESTYLE_DASHDOTDOT
-                n_GridPen.DashStyle = Drawing2D.DashStyle.DashDotDot
-            Case TREND_LINESTYLE.TREND_LINESTYLE_DASHDOT
-                n_GridPen.DashStyle = Drawing2D.DashStyle.DashDot
-            Case TREND_LINESTYLE.TREND_LINESTYLE_DASH
-                n_GridPen.DashStyle = Drawing2D.DashStyle.Dash
-        End Select
+        n_GridPen = CreateGridPen()
 
         Dim nPos, nStartPosV, nStopPosV, nXPos As Integer
         For i As Integer = 0 To m_Tracks.Count - 1
