@@ -604,9 +604,9 @@ L0:
                 If XMin < m_XMin Then XMin = m_XMin
                 If XMin <> m_XDisplayMin Or XMax <> m_XDisplayMax Then cstSetXDisplay(XMin, XMax) : bChanged = True
         End Select
-        ' The line is drawn at mi_DataCursorX and the DataCursorX getter reads it back, so the
-        ' position the key chose is carried over to it.
-        If m_XDataType = 0 Then mi_DataCursorX = m_DataCursorX Else mi_DataCursorX = MyLog10(m_DataCursorX)
+        ' The line is drawn at mi_DataCursorX, so the key's position is converted back to it, as
+        ' cstSetXDisplay already did when the window moved.
+        If Not bChanged Then X_Convert(True)
         ' This event fires for every key that passes the guards above, including keys that
         ' change nothing.
         RaiseEvent cstDataCursorChanged(m_DataCursorX)
