@@ -26,9 +26,7 @@ Partial Public Class Trend
                     .TrackID = 0
                 End If
 
-                If m_Tracks(.TrackID).Scales.Count > 0 Then
-                    bScale = True
-                End If
+                bScale = m_Tracks(.TrackID).Scales.Count > 0
 
                 ' This check reads m_Tracks(.TrackID), so it relies on TrackID having been
                 ' corrected just above.
@@ -61,6 +59,12 @@ Partial Public Class Trend
                     ' read.
                     Y_Convert(m_Tracks(.TrackID).Scales(.ScaleID), True)
                     nValueRange = mi_YDisplayMax - mi_YDisplayMin
+                    ' On a logarithmic scale YValue goes through MyLog10, into the space of that range.
+                    If m_Tracks(.TrackID).Scales(.ScaleID).DataType > TREND_DATATYPE.TREND_DATA_LINEAR Then
+                        yDataValue = MyLog10(.YValue)
+                    Else
+                        yDataValue = .YValue
+                    End If
                     ' StartPos and StopPos are fractions of the track height. With Top 100,
                     ' Height 400, StartPos 0.25 and StopPos 0.75, the scale spans Y 200 to
                     ' 400. The swap keeps the height non-negative when StartPos is greater
@@ -106,9 +110,9 @@ Partial Public Class Trend
                             ' With Top 200, Height 200, a range of 0 to 100 and YValue 25, the
                             ' result is 200 + 200 * 75 / 100 = 350. Inverted, the same value
                             ' gives 400 - 150 = 250.
-                            nYAxisPos = rctScale.Top + rctScale.Height * (mi_YDisplayMax - .YValue) / nValueRange
+                            nYAxisPos = rctScale.Top + rctScale.Height * (mi_YDisplayMax - yDataValue) / nValueRange
                         Else
-                            nYAxisPos = rctScale.Bottom - rctScale.Height * (mi_YDisplayMax - .YValue) / nValueRange
+                            nYAxisPos = rctScale.Bottom - rctScale.Height * (mi_YDisplayMax - yDataValue) / nValueRange
                         End If
                         If .YAlignMode = ClockwiseAlign.topleft Then
                             ptRect.Y = nYAxisPos
@@ -131,9 +135,9 @@ Partial Public Class Trend
                             ' In horizontal layout the Y values run across the width. Without
                             ' Invert, mi_YDisplayMax sits at the right edge of the scale; with
                             ' Invert it sits at the left edge.
-                            nYAxisPos = rctScale.Right - rctScale.Width * (mi_YDisplayMax - .YValue) / nValueRange
+                            nYAxisPos = rctScale.Right - rctScale.Width * (mi_YDisplayMax - yDataValue) / nValueRange
                         Else
-                            nYAxisPos = rctScale.Left + rctScale.Width * (mi_YDisplayMax - .YValue) / nValueRange
+                            nYAxisPos = rctScale.Left + rctScale.Width * (mi_YDisplayMax - yDataValue) / nValueRange
                         End If
                         If .YAlignMode = ClockwiseAlign.topleft Then
                             ptRect.X = nYAxisPos
@@ -151,6 +155,7 @@ Partial Public Class Trend
                         g.SetClip(m_Tracks(.TrackID).ClientRect)
                         pthMark = CreateMarkPath(.Shape, ptRect)
                         DrawMarkPath(g, pthMark, .FillStartColor, .FillEndColor, .GradientMode, .BorderColor, .BorderWidth, .Picture, .PictureTransparent, .PictureTransColor, .ShadowWidth, Color.FromArgb(96, Color.Black))
+                        pthMark.Dispose()
                     End If
                 End If
             End With
@@ -191,6 +196,7 @@ Partial Public Class Trend
                 mdx.Dispose()
                 mdx = Nothing
             End If
+            i_drawPath.Dispose()
         End If
 
         'Draw
@@ -351,7 +357,7 @@ Partial Public Class Trend
                     End If
                 ElseIf nShape = MarkShape.RightArrow Then
                     ' For horizontal arrows the head depth equals rc.Height. The shaft
-                    ' half-thickness is CInt(rc.Width / 6), measured out from the centre line.
+                    ' half-thickness is CInt(rc.Height / 6), measured out from the centre line.
                     If rc.Height < rc.Width Then
                         ptsArrow(0).X = rc.Right
                         ptsArrow(0).Y = rc.Top + rc.Height / 2
@@ -360,9 +366,9 @@ Partial Public Class Trend
                         ptsArrow(6).X = ptsArrow(1).X
                         ptsArrow(6).Y = rc.Bottom
                         ptsArrow(2).X = ptsArrow(1).X
-                        ptsArrow(2).Y = ptsArrow(0).Y - CInt(rc.Width / 6)
+                        ptsArrow(2).Y = ptsArrow(0).Y - CInt(rc.Height / 6)
                         ptsArrow(5).X = ptsArrow(1).X
-                        ptsArrow(5).Y = ptsArrow(0).Y + CInt(rc.Width / 6)
+                        ptsArrow(5).Y = ptsArrow(0).Y + CInt(rc.Height / 6)
                         ptsArrow(3).X = rc.Left
                         ptsArrow(3).Y = ptsArrow(2).Y
                         ptsArrow(4).X = rc.Left
@@ -388,9 +394,9 @@ Partial Public Class Trend
                         ptsArrow(6).X = ptsArrow(1).X
                         ptsArrow(6).Y = rc.Bottom
                         ptsArrow(2).X = ptsArrow(1).X
-                        ptsArrow(2).Y = ptsArrow(0).Y - CInt(rc.Width / 6)
+                        ptsArrow(2).Y = ptsArrow(0).Y - CInt(rc.Height / 6)
                         ptsArrow(5).X = ptsArrow(1).X
-                        ptsArrow(5).Y = ptsArrow(0).Y + CInt(rc.Width / 6)
+                        ptsArrow(5).Y = ptsArrow(0).Y + CInt(rc.Height / 6)
                         ptsArrow(3).X = rc.Right
                         ptsArrow(3).Y = ptsArrow(2).Y
                         ptsArrow(4).X = rc.Right
@@ -715,7 +721,7 @@ Partial Public Class Trend
             ' Any of the letters y, m, d, h or s in the format sends the value through
             ' DoubleToDate and a date format. Every other format goes through Format as a
             ' number.
-            If InStr(m_XLabelFormat, "y".ToLower) <> 0 Or InStr(m_XLabelFormat, "m".ToLower) <> 0 Or InStr(m_XLabelFormat, "d".ToLower) <> 0 Or InStr(m_XLabelFormat, "h".ToLower) <> 0 Or InStr(m_XLabelFormat, "s".ToLower) <> 0 Then
+            If InStr(m_XLabelFormat.ToLower, "y") <> 0 Or InStr(m_XLabelFormat.ToLower, "m") <> 0 Or InStr(m_XLabelFormat.ToLower, "d") <> 0 Or InStr(m_XLabelFormat.ToLower, "h") <> 0 Or InStr(m_XLabelFormat.ToLower, "s") <> 0 Then
                 n_LabelStr = DoubleToDate(Value).ToString(m_XLabelFormat)
             Else
                 n_LabelStr = Format(Value, m_XLabelFormat)

@@ -213,17 +213,22 @@ L0:
             rc = Rectangle.Truncate(nPath2.GetBounds)
             DrawGradientPath(g, nPath2, rc, nShadowColor, nShadowColor, 0)
             If nBorderWidth > 0 Then
-                g.DrawPath(New Pen(nShadowColor, nBorderWidth), nPath2)
+                Using shadowPen As New Pen(nShadowColor, nBorderWidth)
+                    g.DrawPath(shadowPen, nPath2)
+                End Using
             End If
             ' Align 0 puts the text 2 px right of the box. Any other value right-aligns it to
             ' end 2 px left of the box. Both raise it 2 px.
-            If nTextAlign = 0 Then 'Left
-                g.DrawString(nText, nTextFont, New SolidBrush(nShadowColor), rc.Right + 2 + nTextXOffset, rc.Top - 2 + nTextYOffset)
-            Else 'Right
-                tx = g.MeasureString(nText, nTextFont).Width
-                g.DrawString(nText, nTextFont, New SolidBrush(nShadowColor), rc.Left - 2 - tx + nTextXOffset, rc.Top - 2 + nTextYOffset)
-            End If
+            Using shadowBrush As New SolidBrush(nShadowColor)
+                If nTextAlign = 0 Then 'Left
+                    g.DrawString(nText, nTextFont, shadowBrush, rc.Right + 2 + nTextXOffset, rc.Top - 2 + nTextYOffset)
+                Else 'Right
+                    tx = g.MeasureString(nText, nTextFont).Width
+                    g.DrawString(nText, nTextFont, shadowBrush, rc.Left - 2 - tx + nTextXOffset, rc.Top - 2 + nTextYOffset)
+                End If
+            End Using
             If Not mx Is Nothing Then mx.Dispose() : mx = Nothing
+            nPath2.Dispose()
         End If
 
         rc = Rectangle.Truncate(nPath.GetBounds)
@@ -242,14 +247,18 @@ L0:
             End If
         End If
         If nBorderWidth > 0 Then
-            g.DrawPath(New Pen(nBorderColor, nBorderWidth), nPath)
+            Using borderPen As New Pen(nBorderColor, nBorderWidth)
+                g.DrawPath(borderPen, nPath)
+            End Using
         End If
-        If nTextAlign = 0 Then 'Left
-            g.DrawString(nText, nTextFont, New SolidBrush(nTextColor), rc.Right + 2 + nTextXOffset, rc.Top - 2 + nTextYOffset)
-        Else 'Right
-            tx = g.MeasureString(nText, nTextFont).Width
-            g.DrawString(nText, nTextFont, New SolidBrush(nTextColor), rc.Left - 2 - tx + nTextXOffset, rc.Top - 2 + nTextYOffset)
-        End If
+        Using textBrush As New SolidBrush(nTextColor)
+            If nTextAlign = 0 Then 'Left
+                g.DrawString(nText, nTextFont, textBrush, rc.Right + 2 + nTextXOffset, rc.Top - 2 + nTextYOffset)
+            Else 'Right
+                tx = g.MeasureString(nText, nTextFont).Width
+                g.DrawString(nText, nTextFont, textBrush, rc.Left - 2 - tx + nTextXOffset, rc.Top - 2 + nTextYOffset)
+            End If
+        End Using
     End Sub
     Private Sub DrawLegend(ByVal g As Graphics)
         Dim itm As LegendItem, rc As Rectangle, nPath As GraphicsPath
@@ -268,7 +277,7 @@ L0:
                                Color.FromArgb(96, Color.Black), _
                                .Text, .TextFont, .TextAlign, .TextXOffset, .TextYOffset, .TextColor)
             End With
-            nPath.Reset()
+            nPath.Dispose()
         Next itm
     End Sub
     Private Sub MyBitBlt(ByVal SourceGraphics As Graphics, ByVal TargetGraphics As Graphics, ByVal Width As Integer, ByVal Height As Integer)

@@ -224,8 +224,8 @@ Partial Public Class Trend
         ' tracks, legends and captions.
         cg.DrawImage(mi_StaticImage, 0, 0)
 
-        ' DrawDynamic takes the pre-cursor snapshot at its end, so anything drawn after it
-        ' here, such as the glass effect, is not part of that snapshot.
+        ' DrawDynamic takes the pre-cursor snapshot at its end and lays the glass effect on it
+        ' there, since the effect is drawn here only after it.
         If m_Tracks.Count > 0 Then DrawDynamic(cg)
         If m_Effect > 0 Then DrawBackGlassEffect(cg)
         cg.Dispose() : cg = Nothing
@@ -281,6 +281,7 @@ Partial Public Class Trend
             Dim gg As Graphics
             gg = Graphics.FromImage(mi_BeforeDataCursorImage)
             gg.DrawImage(m_Image, 0, 0)
+            If m_Effect > 0 Then DrawBackGlassEffect(gg)
             gg.Dispose() : gg = Nothing
         End If
 
@@ -586,14 +587,12 @@ Partial Public Class Trend
             End If
 
             If m_XDataType = 0 Then
-                ' Any lowercase y, m, d, h or s in the format makes the value a date. The test
-                ' is case-sensitive, so a format with only upper-case letters is formatted as
-                ' a number.
-                If InStr(m_XLabelFormat, "y".ToLower, CompareMethod.Binary) <> 0 Or
-                   InStr(m_XLabelFormat, "m".ToLower, CompareMethod.Binary) <> 0 Or
-                   InStr(m_XLabelFormat, "d".ToLower, CompareMethod.Binary) <> 0 Or
-                   InStr(m_XLabelFormat, "h".ToLower, CompareMethod.Binary) <> 0 Or
-                   InStr(m_XLabelFormat, "s".ToLower, CompareMethod.Binary) <> 0 Then
+                ' Any y, m, d, h or s in the format, in either case, makes the value a date.
+                If InStr(m_XLabelFormat.ToLower, "y", CompareMethod.Binary) <> 0 Or
+                   InStr(m_XLabelFormat.ToLower, "m", CompareMethod.Binary) <> 0 Or
+                   InStr(m_XLabelFormat.ToLower, "d", CompareMethod.Binary) <> 0 Or
+                   InStr(m_XLabelFormat.ToLower, "h", CompareMethod.Binary) <> 0 Or
+                   InStr(m_XLabelFormat.ToLower, "s", CompareMethod.Binary) <> 0 Then
                     mi_Label = DoubleToDate(mi_Value).ToString(m_XLabelFormat)
                 Else
                     mi_Label = Format(mi_Value, m_XLabelFormat)

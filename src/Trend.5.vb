@@ -680,6 +680,7 @@ lblFind:
                nYPos = CInt(mi_DataCursorPosY)
            Else
                If (mi_DataCursorX < mi_XDisplayMin Or mi_DataCursorX > mi_XDisplayMax) Then
+                   path.Dispose()
                    Return
                End If
 
@@ -845,7 +846,9 @@ lblFind:
            DrawGradientPath(g, path, rectValue, m_DataCursorWindowBackFillStartColor, m_DataCursorWindowBackFillEndColor, m_DataCursorWindowBackGradientMode)
 
            If m_DataCursorWindowBorderWidth > 0 Then
-               g.DrawPath(New Pen(m_DataCursorWindowBorderColor, CType(m_DataCursorWindowBorderWidth, Single)), path)
+               Using borderPen As New Pen(m_DataCursorWindowBorderColor, CType(m_DataCursorWindowBorderWidth, Single))
+                   g.DrawPath(borderPen, path)
+               End Using
            End If
 
            Draw3DText(g, strText, m_DataCursorWindowTextFont, rectValue, m_DataCursorWindowTextColor, 4, 0, 0, System.Drawing.Color.FromArgb(96, System.Drawing.Color.Black))
@@ -861,7 +864,9 @@ lblFind:
                    path.AddRectangle(rectTemp)
                    DrawGradientPath(g, path, rectTemp, System.Drawing.Color.FromArgb(96, System.Drawing.Color.Black), System.Drawing.Color.FromArgb(96, System.Drawing.Color.Black), 0)
                    If m_DataCursorWindowBorderWidth > 0 Then
-                       g.DrawPath(New Pen(System.Drawing.Color.FromArgb(96, System.Drawing.Color.Black), CType(m_DataCursorWindowBorderWidth, Single)), path)
+                       Using shadowPen As New Pen(System.Drawing.Color.FromArgb(96, System.Drawing.Color.Black), CType(m_DataCursorWindowBorderWidth, Single))
+                           g.DrawPath(shadowPen, path)
+                       End Using
                    End If
                    path.Reset()
                End If
@@ -869,7 +874,9 @@ lblFind:
                path.AddRectangle(rectText)
                DrawGradientPath(g, path, rectText, m_DataCursorWindowBackFillStartColor, m_DataCursorWindowBackFillEndColor, m_DataCursorWindowBackGradientMode)
                If m_DataCursorWindowBorderWidth > 0 Then
-                   g.DrawPath(New Pen(m_DataCursorWindowBorderColor, CType(m_DataCursorWindowBorderWidth, Single)), path)
+                   Using borderPen As New Pen(m_DataCursorWindowBorderColor, CType(m_DataCursorWindowBorderWidth, Single))
+                       g.DrawPath(borderPen, path)
+                   End Using
                End If
 
                Draw3DText(g, m_DataCursorWindowText, m_DataCursorWindowTextFont, rectText, m_DataCursorWindowTextColor, 4, 0, 0, System.Drawing.Color.FromArgb(96, System.Drawing.Color.Black))

@@ -110,7 +110,7 @@ Partial Public Class Trend
             End If
 
             ' The narrowed clip is kept within the track's client rectangle.
-            If m_rcClient.Left < m_rcClientRect.Left Then m_rcClient.X = m_rcClientRect.Left
+            If m_rcClient.Left < m_rcClientRect.Left Then m_rcClient.Width = m_rcClient.Right - m_rcClientRect.Left : m_rcClient.X = m_rcClientRect.Left
             If m_rcClient.Right > m_rcClientRect.Right Then m_rcClient.Width = m_rcClientRect.Right - m_rcClient.Left
         End If
 

@@ -107,6 +107,7 @@ Partial Public Class Trend
             End If
 
             If mi_rcYBufDataArea.Top < msr_TrackClient.Top Then
+                mi_rcYBufDataArea.Height = mi_rcYBufDataArea.Bottom - msr_TrackClient.Top
                 mi_rcYBufDataArea.Y = msr_TrackClient.Top
             End If
 

@@ -559,8 +559,10 @@ ErrHand:
         ' small font height minus 4.
         Dim fntLabel_sml As Font = New Font(fntFont.Name, fntFont.Size - 2, fntFont.Style)
 
-        g.DrawString(a, fntFont, New SolidBrush(nColor), rc.Left, rc.Top)
-        g.DrawString(b, fntLabel_sml, New SolidBrush(nColor), rc.Right - 6, rc.Top - fntLabel_sml.Height + 4)
+        Using br As New SolidBrush(nColor)
+            g.DrawString(a, fntFont, br, rc.Left, rc.Top)
+            g.DrawString(b, fntLabel_sml, br, rc.Right - 6, rc.Top - fntLabel_sml.Height + 4)
+        End Using
 
         If (Not fntLabel_sml Is Nothing) Then
             fntLabel_sml.Dispose()
@@ -577,9 +579,7 @@ ErrHand:
                     ck.TrackID = 0
                 End If
 
-                If m_Tracks(ck.TrackID).Scales.Count > 0 Then
-                    fp = True
-                End If
+                fp = m_Tracks(ck.TrackID).Scales.Count > 0
                 If ck.ScaleID > m_Tracks(ck.TrackID).Scales.Count - 1 Then
                     ck.ScaleID = 0
                 End If
@@ -605,6 +605,12 @@ ErrHand:
                     ' below.
                     Y_Convert(m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID), True)
                     bk = mi_YDisplayMax - mi_YDisplayMin
+                    ' On a logarithmic scale YValue goes through MyLog10, into the space of that range.
+                    If m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID).DataType > TREND_DATATYPE.TREND_DATA_LINEAR Then
+                        yDataValue = MyLog10(ck.YValue)
+                    Else
+                        yDataValue = ck.YValue
+                    End If
 
                     'Convert into local rectangle Rect varible for Plot area
                     If (m_Orientation = ScrollBarOrientation.Horizontal) Then
@@ -643,9 +649,9 @@ ErrHand:
                             ' For example, dg.Top=100, Height=200, display 0..50 and YValue 25
                             ' give 100 + 200*25/50 = 200. Invert measures the same distance from
                             ' the opposite edge instead.
-                            fa = dg.Top + dg.Height * (mi_YDisplayMax - ck.YValue) / bk
+                            fa = dg.Top + dg.Height * (mi_YDisplayMax - yDataValue) / bk
                         Else
-                            fa = dg.Bottom - dg.Height * (mi_YDisplayMax - ck.YValue) / bk
+                            fa = dg.Bottom - dg.Height * (mi_YDisplayMax - yDataValue) / bk
                         End If
                         If ck.YAlignMode = ValueAlignment.LeftTop Then
                             fw = fa
@@ -663,9 +669,9 @@ ErrHand:
                             fw = ey - CInt(fi / 2)
                         End If
                         If m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID).Invert = False Then
-                            fa = dg.Right - dg.Width * (mi_YDisplayMax - ck.YValue) / bk
+                            fa = dg.Right - dg.Width * (mi_YDisplayMax - yDataValue) / bk
                         Else
-                            fa = dg.Left + dg.Width * (mi_YDisplayMax - ck.YValue) / bk
+                            fa = dg.Left + dg.Width * (mi_YDisplayMax - yDataValue) / bk
                         End If
                         If ck.YAlignMode = ValueAlignment.LeftTop Then
                             fx = fa

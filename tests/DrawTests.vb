@@ -89,5 +89,59 @@ Public Class DrawTests
         t.cstRedraw()
         Assert.True(CType(t.Image, Bitmap).GetPixel(t.Width \ 2, 8).GetBrightness() > cPlain.GetBrightness())
         Assert.Equal(cPlain, CType(t.Image, Bitmap).GetPixel(t.Width \ 2, t.Height - 8))
+        ' With a data cursor the frame is shown from the pre-cursor snapshot, glass and all.
+        t.DataCursorMode = 1
+        t.cstRedraw()
+        Assert.True(CType(t.Image, Bitmap).GetPixel(t.Width \ 2, 8).GetBrightness() > cPlain.GetBrightness())
+    End Sub
+
+    <Fact>
+    Public Sub MarksAndAnnotationsSitOnTheirOwnTrackAndScale()
+        Dim t As Trend = ShownTrend(2)
+        t.GraphicSmooth = 0
+        t.Tracks(0).StopPos = 0.45
+        t.Tracks(1).StartPos = 0.55
+        t.Tracks(1).Scales.Clear()
+        Dim oScale As ScaleItem = t.Tracks(0).Scales(0)
+        oScale.DataType = 1
+        oScale.Min = 1 : oScale.DisplayMin = 1
+        oScale.Max = 1000 : oScale.DisplayMax = 1000
+        ' Items on the track without scales are skipped; those after them are still drawn.
+        t.Marks.Add(New MarkItem With {.XValue = 5, .YValue = 10, .FillStartColor = Color.Teal, .FillEndColor = Color.Teal})
+        t.Marks.Add(New MarkItem With {.TrackID = 1, .XValue = 5, .YValue = 10})
+        t.Marks.Add(New MarkItem With {.XValue = 12, .YValue = 100, .Shape = MarkShape.RightArrow, .Width = 60, .Height = 12, .BorderWidth = 0, .FillStartColor = Color.Olive, .FillEndColor = Color.Olive})
+        t.Annotations.Add(New AnnotationItem With {.XValue = 15, .YValue = 10, .Text = "Log", .BackFillStartColor = Color.Navy, .BackFillEndColor = Color.Navy})
+        t.Annotations.Add(New AnnotationItem With {.TrackID = 1, .XValue = 15, .YValue = 10, .Text = "None"})
+        t.Annotations.Add(New AnnotationItem With {.XValue = 5, .YValue = 300, .Text = "After", .BackFillStartColor = Color.Maroon, .BackFillEndColor = Color.Maroon})
+        t.cstRedraw()
+        ' 10 on a 1..1000 log scale lies a third of the way up.
+        Dim rc As Rectangle = t.Tracks(0).Rect
+        Dim rcLog As New Rectangle(rc.Left, rc.Bottom - rc.Height \ 3 - 8, rc.Width, 16)
+        Assert.True(CountColor(t, rcLog, Color.Teal) > 0)
+        Assert.True(CountColor(t, rcLog, Color.Navy) > 0)
+        Assert.True(CountColor(t, rc, Color.Maroon) > 0)
+        ' A wide arrow keeps its shaft inside its 60 x 12 box.
+        Dim nOlive As Integer = CountColor(t, rc, Color.Olive)
+        Assert.True(nOlive > 0)
+        Assert.True(nOlive < 60 * 12 \ 2)
+    End Sub
+
+    <Fact>
+    Public Sub SweepModeCutsTheNewestPointAtTheSweepLine()
+        For Each nOrientation As Integer In {0, 1}
+            Dim t As Trend = ShownTrend()
+            t.GraphicSmooth = 0
+            t.Orientation = nOrientation
+            t.DisplayMode = 1
+            t.Vars.Add(New VarItem With {.PointShape = 1, .PointSize = 12, .PointBorderWidth = 0, .PointFillStartColor = Color.Lime})
+            t.cstAllocateBuffer()
+            t.cstAddYArray(0, Enumerable.Repeat(50.0, 10).ToArray())
+            t.cstRedraw()
+            Dim nSweep As Integer = Field(t, "mi_SweepLinePos")
+            Dim rc As Rectangle = t.Tracks(0).ClientRect
+            Dim rcAfter As Rectangle = If(nOrientation = 0, New Rectangle(nSweep + 1, rc.Top, 20, rc.Height), New Rectangle(rc.Left, nSweep + 1, rc.Width, 20))
+            Assert.True(CountColor(t, rc, Color.Lime) > 0)
+            Assert.Equal(0, CountColor(t, rcAfter, Color.Lime))
+        Next
     End Sub
 End Class
