@@ -168,10 +168,12 @@ Partial Public Class Trend
             If Not mi_StaticImage Is Nothing Then mi_StaticImage.Dispose()
             mi_StaticImage = New Bitmap(Me.Width, Me.Height)
             ' The cursor backup image is allocated only when a data cursor mode is active;
-            ' otherwise it keeps its previous value.
+            ' otherwise an old one is dropped, and the DataCursorMode setter makes it anew.
             If m_DataCursorMode > 0 Then
                 If Not mi_BeforeDataCursorImage Is Nothing Then mi_BeforeDataCursorImage.Dispose()
                 mi_BeforeDataCursorImage = New Bitmap(Me.Width, Me.Height)
+            ElseIf Not mi_BeforeDataCursorImage Is Nothing Then
+                mi_BeforeDataCursorImage.Dispose() : mi_BeforeDataCursorImage = Nothing
             End If
         End If
 L0:

@@ -118,7 +118,7 @@ errexit:
 
         If mi_YDataBuf Is Nothing Then Exit Function
 
-        nLowIndex = GetIndexByCursorX(m_DataCursorX, nVarID)
+        nLowIndex = GetIndexByCursorX(If(m_XDataType = 0, m_DataCursorX, MyLog10(m_DataCursorX)), nVarID)
 
         If m_Tracks.Item(m_Vars.Item(nVarID).TrackID).Scales.Item(m_Vars.Item(nVarID).ScaleID).DataType = 0 Then
             nLowYValue = mi_YDataBuf(nLowIndex, nVarID)
@@ -224,9 +224,8 @@ errexit:
             mi_DataCursorX = MyLog10(m_DataCursorX)
         End If
 
-        ' The lookup uses the raw cursor X, while mi_DataCursorX keeps the log form for other
-        ' code.
-        nIndex = GetIndexByCursorX(m_DataCursorX, nVarID)
+        ' The lookup takes the cursor X in display units, log form included.
+        nIndex = GetIndexByCursorX(mi_DataCursorX, nVarID)
         nXDate = mi_CandleXDateBuf(nIndex, nVarID)
         nOpen = mi_CandleOpenBuf(nIndex, nVarID)
         nClose = mi_CandleCloseBuf(nIndex, nVarID)
@@ -636,7 +635,7 @@ errexit:
     Public Sub cstClearAfter(ByVal X As Double)
         Dim i As Integer
         Dim j As Integer
-        Dim nData() As Integer
+        Dim nData() As Integer, nStart() As Integer, k As Integer
         Dim nXBuf(,) As Double
         Dim nYBuf(,) As Double
 
@@ -650,22 +649,26 @@ errexit:
         nYBuf = mi_YDataBuf
 
         ReDim nData(m_Vars.Count - 1)
+        ReDim nStart(m_Vars.Count - 1)
 
+        ' The count of points held and, once the ring buffer has wrapped, the slot of the oldest.
         For i = 0 To m_Vars.Count - 1
-            nData(i) = LatestBufIndex(i)
+            nData(i) = m_Vars.Item(i).CurrentBufIndex
+            If m_Vars.Item(i).m_IsBufferFull Then nStart(i) = m_Vars.Item(i).m_BufIndex Mod m_BufferSize
         Next
 
-        ' The latest indices are read before clearing so each variable's old extent is still
+        ' The counts are read before clearing so each variable's old extent is still
         ' known.
         ClearAllBuf()
 
         For i = 0 To m_Vars.Count - 1
-            ' Each variable is rebuilt by re-adding the kept points in physical slot order, so
+            ' Each variable is rebuilt by re-adding the kept points from the oldest on, so
             ' indexes and statistics are derived again. Points exactly at X are kept. Only X/Y
             ' pairs are re-added, not candle values.
-            For j = 0 To nData(i)
-                If nXBuf(j, i) <= X Then
-                    SaveDataToBuf(i, nXBuf(j, i), nYBuf(j, i))
+            For j = 0 To nData(i) - 1
+                k = (nStart(i) + j) Mod m_BufferSize
+                If nXBuf(k, i) <= X Then
+                    SaveDataToBuf(i, nXBuf(k, i), nYBuf(k, i))
                 End If
             Next
 
@@ -685,7 +688,7 @@ errexit:
     Public Sub cstClearBefore(ByVal X As Double)
         Dim i As Integer
         Dim j As Integer
-        Dim nData() As Integer
+        Dim nData() As Integer, nStart() As Integer, k As Integer
         Dim nXBuf(,) As Double
         Dim nYBuf(,) As Double
 
@@ -699,17 +702,21 @@ errexit:
         nYBuf = mi_YDataBuf
 
         ReDim nData(m_Vars.Count - 1)
+        ReDim nStart(m_Vars.Count - 1)
 
+        ' The count of points held and, once the ring buffer has wrapped, the slot of the oldest.
         For i = 0 To m_Vars.Count - 1
-            nData(i) = LatestBufIndex(i)
+            nData(i) = m_Vars.Item(i).CurrentBufIndex
+            If m_Vars.Item(i).m_IsBufferFull Then nStart(i) = m_Vars.Item(i).m_BufIndex Mod m_BufferSize
         Next
 
         ClearAllBuf()
         For i = 0 To m_Vars.Count - 1
-            For j = 0 To nData(i)
+            For j = 0 To nData(i) - 1
+                k = (nStart(i) + j) Mod m_BufferSize
                 ' Points exactly at X are kept.
-                If nXBuf(j, i) >= X Then
-                    SaveDataToBuf(i, nXBuf(j, i), nYBuf(j, i))
+                If nXBuf(k, i) >= X Then
+                    SaveDataToBuf(i, nXBuf(k, i), nYBuf(k, i))
                 End If
             Next
 

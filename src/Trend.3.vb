@@ -795,8 +795,8 @@ L0:
             If m_DataCursorMode = Value Then Exit Property
             If Value < 0 Or Value > 2 Then Exit Property
             m_DataCursorMode = Value
-            ' The buffer bitmap is created only once, at the control's size at that moment. Later
-            ' cursor mode changes reuse it.
+            ' The buffer bitmap is created when there is none, at the control's size at that
+            ' moment; a resize with the cursor off drops it.
             If m_DataCursorMode > 0 AndAlso mi_BeforeDataCursorImage Is Nothing Then
                 mi_BeforeDataCursorImage = New System.Drawing.Bitmap(Me.Width, Me.Height)
             End If

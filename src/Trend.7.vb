@@ -170,7 +170,8 @@ Partial Public Class Trend
         End With
 
         ' y_fillarea is the baseline for area fills and bars: the set point's Y position,
-        ' clamped into the data rectangle.
+        ' clamped into the data rectangle. On a log scale the set point is in decades too.
+        If nDataType <> ScaleDataType.NONLOG Then fSetPointValue = MyLog10(fSetPointValue)
         If Not bInvert Then
             y_fillarea = m_rcData.Top + (m_nHMax - fSetPointValue) * m_rcData.Height / m_nYDispRange
         Else

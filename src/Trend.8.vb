@@ -161,6 +161,7 @@ Partial Public Class Trend
         mb_AreaFill = tmpVarItem.AreaFill
 
         md_Broken = tmpVarItem.SetPointValue
+        If mi_DataType <> 0 Then md_Broken = MyLog10(md_Broken)
 
         mi_LineWidth = tmpVarItem.LineWidth
 

@@ -228,8 +228,9 @@ ErrHand:
         Dim nRect2 As Rectangle, rc As Rectangle
 
         If m_Orientation = ScrollBarOrientation.Horizontal Then
-            ' The separation is a fraction of the control height. It is converted to pixels here.
-            Dim nSep As Integer = Me.Height * m_TrackSeparation
+            ' The separation is a fraction of the plot area height, as in SetTrackSizeBySep. It is
+            ' converted to pixels here.
+            Dim nSep As Integer = nRect.Height * m_TrackSeparation
             ' The gap is centred on the pointer, so this value is the new bottom of the upper
             ' track.
             nNearestValue = e.Y - nSep / 2
@@ -316,7 +317,7 @@ ErrHand:
                 Next 'i
             End If
         Else
-            Dim nSep As Integer = Me.Width * m_TrackSeparation
+            Dim nSep As Integer = nRect.Width * m_TrackSeparation
             ' Tracks run right to left, so this value is the new left edge of the right-hand
             ' track, mi_ResizeTrackID-1.
             nNearestValue = e.X + nSep / 2

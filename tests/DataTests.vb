@@ -133,6 +133,16 @@ Public Class DataTests
         Assert.Equal({3.0, 3.0}, Read(t, 2, 2))
         t.cstClearAll()
         Assert.Equal(0, t.cstGetXYValueFromBuf(2, 1, X, Y))
+        ' A wrapped buffer keeps its order, and a variable without data stays empty.
+        t = TrendWithVars(2)
+        t.cstAddYArray(0, {1.0, 2.0, 3.0, 4.0, 5.0, 6.0, 7.0})
+        t.cstClearAfter(6)
+        Assert.Equal({3.0, 3.0}, Read(t, 0, 1))
+        Assert.Equal({6.0, 6.0}, Read(t, 0, 4))
+        Assert.Equal(0, t.cstGetXYValueFromBuf(1, 1, X, Y))
+        t.cstClearBefore(4)
+        Assert.Equal({4.0, 4.0}, Read(t, 0, 1))
+        Assert.Equal(0, t.cstGetXYValueFromBuf(0, 4, X, Y))
     End Sub
 
     <Fact>

@@ -127,6 +127,29 @@ Public Class DrawTests
     End Sub
 
     <Fact>
+    Public Sub AnAreaFillGrowsFromItsSetPointOnALogScale()
+        Dim t As Trend = ShownTrend()
+        t.GraphicSmooth = 0
+        Dim oScale As ScaleItem = t.Tracks(0).Scales(0)
+        oScale.DataType = 1
+        oScale.Min = 1 : oScale.DisplayMin = 1
+        oScale.Max = 1000 : oScale.DisplayMax = 1000
+        t.Vars.Add(New VarItem With {.AreaFill = True, .SetPointValue = 10, .PointFillStartColor = Color.Pink, .PointFillEndColor = Color.Pink})
+        t.cstAllocateBuffer()
+        t.cstAddYArray(0, Enumerable.Repeat(100.0, 20).ToArray())
+        ' The fill lies between 10 and 100, a third and two thirds of the way up or across.
+        For Each nOrientation As Integer In {0, 1}
+            t.Orientation = nOrientation
+            t.cstRedraw()
+            Dim rc As Rectangle = t.Tracks(0).ClientRect
+            Dim rcMiddle As Rectangle = If(nOrientation = 0, New Rectangle(rc.Left, rc.Top + rc.Height \ 2, rc.Width, 1), New Rectangle(rc.Left + rc.Width \ 2, rc.Top, 1, rc.Height))
+            Dim rcOuter As Rectangle = If(nOrientation = 0, New Rectangle(rc.Left, rc.Top + rc.Height \ 5, rc.Width, 1), New Rectangle(rc.Right - rc.Width \ 5, rc.Top, 1, rc.Height))
+            Assert.True(CountColor(t, rcMiddle, Color.Pink) > 0, $"orientation {nOrientation}")
+            Assert.Equal(0, CountColor(t, rcOuter, Color.Pink))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub SweepModeCutsTheNewestPointAtTheSweepLine()
         For Each nOrientation As Integer In {0, 1}
             Dim t As Trend = ShownTrend()

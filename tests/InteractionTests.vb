@@ -123,12 +123,15 @@ Public Class InteractionTests
         Dim nResized As Integer
         AddHandler t.cstTrackResized, Sub() nResized += 1
         Dim nGap As Integer = (t.Tracks(0).Rect.Bottom + t.Tracks(1).Rect.Top) \ 2
+        Dim nSep As Integer = t.Tracks(1).Rect.Top - t.Tracks(0).Rect.Bottom
         Dim X As Integer = t.Tracks(0).Rect.Left + 50
         Mouse(t, "Down", MouseButtons.Left, X, nGap)
         Mouse(t, "Move", MouseButtons.Left, X, nGap + 30)
         Mouse(t, "Up", MouseButtons.Left, X, nGap + 30)
         Assert.Equal(1, nResized)
-        Assert.Equal(nGap + 30 - t.Height * 0.05, t.Tracks(0).Rect.Bottom, 0)
+        ' The gap keeps its width.
+        Assert.Equal(nGap + 30 - nSep / 2, t.Tracks(0).Rect.Bottom, 0)
+        Assert.Equal(nSep, t.Tracks(1).Rect.Top - t.Tracks(0).Rect.Bottom)
         t.EnableTrackSizing = False
         Mouse(t, "Down", MouseButtons.Left, X, nGap + 30)
         Mouse(t, "Move", MouseButtons.Left, X, nGap)
@@ -161,5 +164,32 @@ Public Class InteractionTests
         Assert.Equal(1.0, t.DataCursorX)
         Assert.Equal(4, nHeard.Count)
         Assert.Equal(1.0, nHeard(3))
+        ' A cursor turned off, resized and on again leaves no old line behind.
+        t.DataCursorMode = 0
+        t.Size = New Size(600, 300)
+        t.DataCursorMode = 1
+        rc = t.Tracks(0).ClientRect
+        Mouse(t, "Down", MouseButtons.Left, rc.Right - 20, rc.Top + 20)
+        Mouse(t, "Move", MouseButtons.Left, rc.Left + 20, rc.Top + 20)
+        Assert.Equal(0, CountColor(t, New Rectangle(rc.Right - 30, rc.Top + 40, 20, rc.Height - 40), Color.SpringGreen))
+    End Sub
+
+    <Fact>
+    Public Sub TheCursorFindsItsSampleOnALogXAxis()
+        Dim t As Trend = ShownTrend()
+        t.Vars.Add(New VarItem)
+        t.Vars.Add(New VarItem With {.GraphType = GraphType.CANDLEBAR})
+        t.cstAllocateBuffer()
+        t.XDataType = 1
+        For i As Integer = 0 To 3
+            t.cstAddXY(0, 10 ^ i, i + 1)
+            t.cstAddXYCandleData(1, 10 ^ i, #1/1/2026#, i + 1, 0, 0, 0)
+        Next
+        t.DataCursorMode = 2
+        t.DataCursorX = 10
+        Assert.Equal(2.0, t.cstCursorValue(0))
+        Dim O, C, H, L As Double, D As Date
+        Assert.Equal(1, t.cstCursorCanldeValue(1, D, O, C, H, L))
+        Assert.Equal(2.0, O)
     End Sub
 End Class
