@@ -461,6 +461,7 @@ L0:
         ' cursor.
         If m_DataCursorMode <> 2 Then Exit Sub
         ' Feeding and the sliders move only the mi_ window; the keys page from the one shown.
+        ' GetIndexByCursorX takes display units, so its lookups read the mi_ fields.
         X_Convert(False)
 
         Select Case e.KeyCode
@@ -489,7 +490,7 @@ L0:
                     ' through the X buffer, and the other pair moves the cursor one pixel
                     ' inside the clicked track. Direction 0 reverses which key goes to lower
                     ' indexes.
-                    Dim Index As Integer = GetIndexByCursorX(m_DataCursorX, 0)
+                    Dim Index As Integer = GetIndexByCursorX(mi_DataCursorX, 0)
                     If m_Direction = 0 Then
                         If Index > 0 Then Index -= 1
                     Else
@@ -543,7 +544,7 @@ L0:
                     End If
                 End If
                 If bCanMove Then
-                    Dim Index As Integer = GetIndexByCursorX(m_DataCursorX, 0)
+                    Dim Index As Integer = GetIndexByCursorX(mi_DataCursorX, 0)
                     If m_Direction = 0 Then
                         If Index < LatestBufIndex(0) Then Index += 1
                     Else
@@ -575,7 +576,7 @@ L0:
 
                 ' GetIndexByCursorX can return the sample just left of the window edge, so the
                 ' index moves forward one to keep the cursor on a visible sample.
-                Dim Index As Integer = GetIndexByCursorX(m_XDisplayMin, 0)
+                Dim Index As Integer = GetIndexByCursorX(mi_XDisplayMin, 0)
                 If mi_XDataBuf(Index, 0) < m_XDisplayMin Then
                     If Index < LatestBufIndex(0) Then Index += 1
                 End If
@@ -584,7 +585,7 @@ L0:
 
                 ' Here the index moves back one when the found sample lies past the right edge
                 ' of the window.
-                Dim Index As Integer = GetIndexByCursorX(m_XDisplayMax, 0)
+                Dim Index As Integer = GetIndexByCursorX(mi_XDisplayMax, 0)
                 If mi_XDataBuf(Index, 0) > m_XDisplayMax Then
                     If Index > 0 Then Index -= 1
                 End If
@@ -596,7 +597,7 @@ L0:
                 ' Page keys move both the cursor and the window by one full window width. For
                 ' example, window 100..200 and cursor 150 give cursor near 50 and window
                 ' 0..100, unless clamped at XMin.
-                Dim Index As Integer = GetIndexByCursorX(m_DataCursorX - XDisplaySize, 0)
+                Dim Index As Integer = GetIndexByCursorX(If(m_XDataType = 0, m_DataCursorX - XDisplaySize, MyLog10(m_DataCursorX - XDisplaySize)), 0)
                 m_DataCursorX = mi_XDataBuf(Index, 0)
                 XMin = m_XDisplayMin - XDisplaySize
                 If XMin < m_XMin Then XMin = m_XMin
@@ -607,7 +608,7 @@ L0:
 
                 Dim XMin, XMax, XDisplaySize As Double
                 XDisplaySize = m_XDisplayMax - m_XDisplayMin
-                Dim Index As Integer = GetIndexByCursorX(m_DataCursorX + XDisplaySize, 0)
+                Dim Index As Integer = GetIndexByCursorX(If(m_XDataType = 0, m_DataCursorX + XDisplaySize, MyLog10(m_DataCursorX + XDisplaySize)), 0)
                 m_DataCursorX = mi_XDataBuf(Index, 0)
                 XMax = m_XDisplayMax + XDisplaySize
                 If XMax > m_XMax Then XMax = m_XMax

@@ -191,5 +191,14 @@ Public Class InteractionTests
         Dim O, C, H, L As Double, D As Date
         Assert.Equal(1, t.cstCursorCanldeValue(1, D, O, C, H, L))
         Assert.Equal(2.0, O)
+        ' The keys step from the sample the cursor is on.
+        Dim rc As Rectangle = t.Tracks(0).ClientRect
+        Mouse(t, "Down", MouseButtons.Left, rc.Left + 5, rc.Top + 20)
+        Mouse(t, "Up", MouseButtons.Left, rc.Left + 5, rc.Top + 20)
+        t.DataCursorX = 10
+        Invoke(t, "OnKeyDown", New KeyEventArgs(Keys.Left))
+        Assert.Equal(1.0, t.DataCursorX, 6)
+        Invoke(t, "OnKeyDown", New KeyEventArgs(Keys.End))
+        Assert.Equal(10.0, t.DataCursorX, 6)
     End Sub
 End Class
