@@ -22,6 +22,8 @@ Partial Public Class Trend
            Dim rcClient As Rectangle = m_Tracks(mi_YTwoSldTrackID).Rect
 
            Dim itemY As ScaleItem = m_Tracks(mi_YTwoSldTrackID).Scales(mi_YTwoSldScaleID)
+           ' The sliders move over the scale's own band of the track, where they are drawn.
+           rcClient = GetScaleBand(rcClient, itemY)
 
            ' Y_Convert is called with True before the mi_Y fields are read and with False after
            ' they are written. Any new reads of those fields belong between the two calls.
@@ -32,7 +34,7 @@ Partial Public Class Trend
 
            If m_Orientation = TREND_CLICK.TREND_HORZ Then
                If Not itemY.Invert Then
-                   ' The pixel offset from the track top, less the grab offset mi_TwoSldDeltaY,
+                   ' The pixel offset from the band top, less the grab offset mi_TwoSldDeltaY,
                    ' as a fraction of the height gives how far the display maximum sits below
                    ' YMax. With a 200 px track at top 0, Y of 50, no grab offset and range
                    ' 0..100, the maximum becomes 75.
@@ -907,6 +909,8 @@ lblFind:
            rectTrack = m_Tracks(nTrackID).Rect
 
            Dim itemY As ScaleItem = m_Tracks(nTrackID).Scales(nScaleID)
+           ' The value is read over the scale's own band of the track, where its data is drawn.
+           rectTrack = GetScaleBand(rectTrack, itemY)
 
            '因为游标位置可以移动，恢复原来状态,同时对象的Scale比例也要恢复，为了计算游标的位置，因为计算需要使用Scale
            Y_Convert(itemY, True)
@@ -915,7 +919,7 @@ lblFind:
 
            If m_Orientation = TREND_CLICK.TREND_HORZ Then
                If Not itemY.Invert Then
-                   ' Unlike the sliders, the read-out maps the track over the shown display
+                   ' Unlike the sliders, the read-out maps the band over the shown display
                    ' range, not the full range. Example: display 0..100, a 200 px track at top 0
                    ' and Y of 50 give 75.
                    nValue = mi_YDisplayMax - (mi_YDisplayMax - mi_YDisplayMin) * (Y - rectTrack.Top) / rectTrack.Height

@@ -116,6 +116,24 @@ Public Class InteractionTests
     End Sub
 
     <Fact>
+    Public Sub AScaleOnPartOfItsTrackIsReadAndDraggedOverThatPart()
+        Dim t As Trend = FedTrend()
+        Dim oScale As ScaleItem = t.Tracks(0).Scales(0)
+        oScale.StartPos = 0.5
+        oScale.DisplayMax = 50
+        t.cstRedraw()
+        Dim rc As Rectangle = t.Tracks(0).Rect
+        Dim nTop As Integer = rc.Top + CInt(rc.Height / 2), nHeight As Integer = rc.Bottom - nTop
+        Assert.Equal("25.0", Invoke(t, "GetMouseYValueStr", 0, rc.Left + 50, nTop + nHeight \ 2))
+        ' Between the two sliders the window moves as far as the pointer over the band.
+        Dim pt As Point = Centre(CType(GetType(ScaleItem).GetField("rcYDisplaySld", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(oScale), Rectangle())(0))
+        Mouse(t, "Down", MouseButtons.Left, pt.X, nTop + nHeight * 3 \ 4)
+        Mouse(t, "Move", MouseButtons.Left, pt.X, nTop + nHeight \ 2)
+        Assert.Equal(75.0, oScale.DisplayMax, 0)
+        Assert.Equal(50.0, oScale.DisplayMax - oScale.DisplayMin, 6)
+    End Sub
+
+    <Fact>
     Public Sub DraggingASeparatorResizesTheTracks()
         Dim t As Trend = FedTrend(2)
         t.TrackSeparation = 0.1
