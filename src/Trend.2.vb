@@ -334,11 +334,12 @@ errexit:
             If nRealBufIndex > m_BufferSize - 1 Then nRealBufIndex = nRealBufIndex - m_BufferSize
         End If
 
-        ' Walks backwards through physical slots and stops at slot 0 without wrapping. Example:
-        ' real index 2 with nNum 5 averages slots 2, 1 and 0 and divides by 3.
+        ' Walks backwards through the positions, across the wrap of the slots, and stops at the
+        ' first position. Example: position 3 with nNum 5 averages positions 3, 2 and 1 and
+        ' divides by 3.
         For i = 0 To nNum - 1
-            If nRealBufIndex - i >= 0 Then
-                nSum = nSum + mi_CandleCloseBuf(nRealBufIndex - i, nVarID)
+            If nBufIndex - i >= 0 Then
+                nSum = nSum + mi_CandleCloseBuf((nRealBufIndex - i + m_BufferSize) Mod m_BufferSize, nVarID)
                 nDataNum = nDataNum + 1
             End If
         Next

@@ -109,6 +109,12 @@ Public Class DataTests
         Assert.Equal({10.0, 12.0}, {O, C})
         Assert.Equal(0, t.cstAddYCandleData(1, d0, 1, 1, 1, 1))
         Assert.Equal(0.0, t.cstGetCandleAvgValue(0, 0, 2))
+        ' Once the buffer has wrapped, the average still runs back from the given position.
+        For i As Integer = 1 To 5
+            t.cstAddYCandleData(0, d0, 0, 10 * i, 0, 0)
+        Next
+        Assert.Equal(30.0, t.cstGetCandleAvgValue(0, 4, 3))
+        Assert.Equal(10.0, t.cstGetCandleAvgValue(0, 1, 3))
     End Sub
 
     <Fact>
