@@ -18,8 +18,8 @@ Partial Public Class Trend
     Private Sub DrawMark(ByVal g As Graphics)
         Dim pthMark As GraphicsPath
         Dim ptRect As Rectangle
-        For Each cl As MarkItem In m_Marks
-            With cl
+        For Each oMark As MarkItem In m_Marks
+            With oMark
                 ' An index past the last track is replaced by 0 on the mark itself, not just
                 ' for this paint.
                 If .TrackID > m_Tracks.Count - 1 Then
@@ -35,7 +35,7 @@ Partial Public Class Trend
                 End If
                 ' For non-value X data, XValue goes through MyLog10 first, so it is compared
                 ' and positioned in the same space as mi_XDisplayMin and mi_XDisplayMax.
-                If m_XDataType = 0 Then
+                If m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                     xDataValue = .XValue
                 Else
                     xDataValue = MyLog10(.XValue)
@@ -44,10 +44,10 @@ Partial Public Class Trend
                 ' The tolerance is half the visible span on each side. With a display range of
                 ' 100 to 200, marks with X from 50 to 250 are placed. Anything past the track
                 ' edges is cut by the track clip set before drawing.
-                bXMore = xDataValue < mi_XDisplayMin - (mi_XDisplayMax - mi_XDisplayMin) / 2
-                bXLess = xDataValue > mi_XDisplayMax + (mi_XDisplayMax - mi_XDisplayMin) / 2
+                bXLess = xDataValue < mi_XDisplayMin - (mi_XDisplayMax - mi_XDisplayMin) / 2
+                bXMore = xDataValue > mi_XDisplayMax + (mi_XDisplayMax - mi_XDisplayMin) / 2
 
-                If bScale And Not (bXMore Or bXLess) Then
+                If bScale And Not (bXLess Or bXMore) Then
                     ptRect.Width = .Width
                     ptRect.Height = .Height
                     ' This is the pixel position along the moving axis. GetXAxisByValue always

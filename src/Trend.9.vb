@@ -572,126 +572,126 @@ ErrHand:
     End Sub
 
     Private Sub DrawAnnotation(ByVal g As Global.System.Drawing.Graphics)
-        For Each ck In m_Annotations
-            If ck.Text <> "" Then
+        For Each oAnnotation In m_Annotations
+            If oAnnotation.Text <> "" Then
                 ' An out-of-range track or scale index is reset to 0 on the annotation itself, so
                 ' the change persists.
-                If ck.TrackID > m_Tracks.Count - 1 Then
-                    ck.TrackID = 0
+                If oAnnotation.TrackID > m_Tracks.Count - 1 Then
+                    oAnnotation.TrackID = 0
                 End If
 
-                fp = m_Tracks(ck.TrackID).Scales.Count > 0
-                If ck.ScaleID > m_Tracks(ck.TrackID).Scales.Count - 1 Then
-                    ck.ScaleID = 0
+                bScale = m_Tracks(oAnnotation.TrackID).Scales.Count > 0
+                If oAnnotation.ScaleID > m_Tracks(oAnnotation.TrackID).Scales.Count - 1 Then
+                    oAnnotation.ScaleID = 0
                 End If
 
                 If m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
-                    fm = ck.XValue
+                    xDataValue = oAnnotation.XValue
                 Else
-                    fm = MyLog10(ck.XValue)
+                    xDataValue = MyLog10(oAnnotation.XValue)
                 End If
                 ' Annotations more than half a display width outside the visible range are
                 ' skipped. For example, a display of 10..20 draws X values from 5 to 25.
-                fr = fm < (mi_XDisplayMin - (mi_XDisplayMax - mi_XDisplayMin) / 2)
-                ft = fm > (mi_XDisplayMax + (mi_XDisplayMax - mi_XDisplayMin) / 2)
+                bXLess = xDataValue < (mi_XDisplayMin - (mi_XDisplayMax - mi_XDisplayMin) / 2)
+                bXMore = xDataValue > (mi_XDisplayMax + (mi_XDisplayMax - mi_XDisplayMin) / 2)
 
-                If fp And Not (fr Or ft) Then
-                    fi = g.MeasureString(ck.Text, ck.Font).Height
-                    fc = g.MeasureString(ck.Text, ck.Font).Width
+                If bScale And Not (bXLess Or bXMore) Then
+                    fTextHeight = g.MeasureString(oAnnotation.Text, oAnnotation.Font).Height
+                    fTextWidth = g.MeasureString(oAnnotation.Text, oAnnotation.Font).Width
 
-                    ey = GetXAxisByValue(fm)
+                    nXAxisPos = GetXAxisByValue(xDataValue)
 
-                    da = m_Tracks(ck.TrackID).Rect
+                    track = m_Tracks(oAnnotation.TrackID).Rect
                     ' With True, Y_Convert only reads the scale; it sets the mi_Y range used
                     ' below.
-                    Y_Convert(m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID), True)
-                    bk = mi_YDisplayMax - mi_YDisplayMin
+                    Y_Convert(m_Tracks(oAnnotation.TrackID).Scales.Item(oAnnotation.ScaleID), True)
+                    nValueRange = mi_YDisplayMax - mi_YDisplayMin
                     ' On a logarithmic scale YValue goes through MyLog10, into the space of that range.
-                    If m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID).DataType > TREND_DATATYPE.TREND_DATA_LINEAR Then
-                        yDataValue = MyLog10(ck.YValue)
+                    If m_Tracks(oAnnotation.TrackID).Scales.Item(oAnnotation.ScaleID).DataType > TREND_DATATYPE.TREND_DATA_LINEAR Then
+                        yDataValue = MyLog10(oAnnotation.YValue)
                     Else
-                        yDataValue = ck.YValue
+                        yDataValue = oAnnotation.YValue
                     End If
 
                     'Convert into local rectangle Rect varible for Plot area
                     If (m_Orientation = ScrollBarOrientation.Horizontal) Then
                         ' Scale StartPos and StopPos are fractions of the track height. The swap
-                        ' keeps ed no greater than ej when StartPos exceeds StopPos.
-                        ed = da.Top + CInt(m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID).StartPos * da.Height)
-                        ej = da.Top + CInt(m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID).StopPos * da.Height)
-                        If ed > ej Then
-                            Swap(ed, ej)
+                        ' keeps nStart no greater than nStop when StartPos exceeds StopPos.
+                        nStart = track.Top + CInt(m_Tracks(oAnnotation.TrackID).Scales.Item(oAnnotation.ScaleID).StartPos * track.Height)
+                        nStop = track.Top + CInt(m_Tracks(oAnnotation.TrackID).Scales.Item(oAnnotation.ScaleID).StopPos * track.Height)
+                        If nStart > nStop Then
+                            Swap(nStart, nStop)
                         End If
-                        dg.Y = ed
-                        dg.Height = ej - ed
+                        rctScale.Y = nStart
+                        rctScale.Height = nStop - nStart
                     Else
 
                         ' Vertical scales are measured from the track's right edge.
-                        ed = da.Right - CInt(m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID).StartPos * da.Width)
-                        ej = da.Right - CInt(m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID).StopPos * da.Width)
-                        If ed > ej Then
-                            Swap(ed, ej)
+                        nStart = track.Right - CInt(m_Tracks(oAnnotation.TrackID).Scales.Item(oAnnotation.ScaleID).StartPos * track.Width)
+                        nStop = track.Right - CInt(m_Tracks(oAnnotation.TrackID).Scales.Item(oAnnotation.ScaleID).StopPos * track.Width)
+                        If nStart > nStop Then
+                            Swap(nStart, nStop)
                         End If
-                        dg.X = ed
-                        dg.Width = ej - ed
+                        rctScale.X = nStart
+                        rctScale.Width = nStop - nStart
                     End If
 
                     If m_Orientation = ScrollBarOrientation.Horizontal Then
                         ' LeftTop starts the text at the point, RightBottom ends it there, and any
                         ' other mode centres it.
-                        If ck.XAlignMode = ValueAlignment.LeftTop Then
-                            fx = ey
-                        ElseIf ck.XAlignMode = ValueAlignment.RightBottom Then
-                            fx = ey - fc
+                        If oAnnotation.XAlignMode = ValueAlignment.LeftTop Then
+                            nTextX = nXAxisPos
+                        ElseIf oAnnotation.XAlignMode = ValueAlignment.RightBottom Then
+                            nTextX = nXAxisPos - fTextWidth
                         Else
-                            fx = ey - CInt(fc / 2)
+                            nTextX = nXAxisPos - CInt(fTextWidth / 2)
                         End If
-                        If m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID).Invert = False Then
-                            ' For example, dg.Top=100, Height=200, display 0..50 and YValue 25
+                        If m_Tracks(oAnnotation.TrackID).Scales.Item(oAnnotation.ScaleID).Invert = False Then
+                            ' For example, rctScale.Top=100, Height=200, display 0..50 and YValue 25
                             ' give 100 + 200*25/50 = 200. Invert measures the same distance from
                             ' the opposite edge instead.
-                            fa = dg.Top + dg.Height * (mi_YDisplayMax - yDataValue) / bk
+                            dYAxisPos = rctScale.Top + rctScale.Height * (mi_YDisplayMax - yDataValue) / nValueRange
                         Else
-                            fa = dg.Bottom - dg.Height * (mi_YDisplayMax - yDataValue) / bk
+                            dYAxisPos = rctScale.Bottom - rctScale.Height * (mi_YDisplayMax - yDataValue) / nValueRange
                         End If
-                        If ck.YAlignMode = ValueAlignment.LeftTop Then
-                            fw = fa
-                        ElseIf ck.YAlignMode = ValueAlignment.RightBottom Then
-                            fw = fa - fi
+                        If oAnnotation.YAlignMode = ValueAlignment.LeftTop Then
+                            nTextY = dYAxisPos
+                        ElseIf oAnnotation.YAlignMode = ValueAlignment.RightBottom Then
+                            nTextY = dYAxisPos - fTextHeight
                         Else
-                            fw = fa - CInt(fi / 2)
+                            nTextY = dYAxisPos - CInt(fTextHeight / 2)
                         End If
                     Else
-                        If ck.XAlignMode = ValueAlignment.LeftTop Then
-                            fw = ey
-                        ElseIf ck.XAlignMode = ValueAlignment.RightBottom Then
-                            fw = ey - fi
+                        If oAnnotation.XAlignMode = ValueAlignment.LeftTop Then
+                            nTextY = nXAxisPos
+                        ElseIf oAnnotation.XAlignMode = ValueAlignment.RightBottom Then
+                            nTextY = nXAxisPos - fTextHeight
                         Else
-                            fw = ey - CInt(fi / 2)
+                            nTextY = nXAxisPos - CInt(fTextHeight / 2)
                         End If
-                        If m_Tracks(ck.TrackID).Scales.Item(ck.ScaleID).Invert = False Then
-                            fa = dg.Right - dg.Width * (mi_YDisplayMax - yDataValue) / bk
+                        If m_Tracks(oAnnotation.TrackID).Scales.Item(oAnnotation.ScaleID).Invert = False Then
+                            dYAxisPos = rctScale.Right - rctScale.Width * (mi_YDisplayMax - yDataValue) / nValueRange
                         Else
-                            fa = dg.Left + dg.Width * (mi_YDisplayMax - yDataValue) / bk
+                            dYAxisPos = rctScale.Left + rctScale.Width * (mi_YDisplayMax - yDataValue) / nValueRange
                         End If
-                        If ck.YAlignMode = ValueAlignment.LeftTop Then
-                            fx = fa
-                        ElseIf ck.YAlignMode = ValueAlignment.RightBottom Then
-                            fx = fa - fc
+                        If oAnnotation.YAlignMode = ValueAlignment.LeftTop Then
+                            nTextX = dYAxisPos
+                        ElseIf oAnnotation.YAlignMode = ValueAlignment.RightBottom Then
+                            nTextX = dYAxisPos - fTextWidth
                         Else
-                            fx = fa - CInt(fc / 2)
+                            nTextX = dYAxisPos - CInt(fTextWidth / 2)
                         End If
                     End If
 
                     ' Each annotation is clipped to its own track's client area. The clip is
                     ' cleared once, after the loop.
-                    g.SetClip(m_Tracks(ck.TrackID).ClientRect)
-                    cs.Width = fc
-                    cs.Height = fi
-                    cs.X = fx + ck.XOffset
-                    cs.Y = fw + ck.YOffset
+                    g.SetClip(m_Tracks(oAnnotation.TrackID).ClientRect)
+                    rcText.Width = fTextWidth
+                    rcText.Height = fTextHeight
+                    rcText.X = nTextX + oAnnotation.XOffset
+                    rcText.Y = nTextY + oAnnotation.YOffset
 
-                    With ck
+                    With oAnnotation
                         ' The background is drawn only when at least one fill colour has non-zero
                         ' alpha.
                         If .BackFillStartColor.A > 0 Or .BackFillEndColor.A > 0 Then
@@ -700,15 +700,15 @@ ErrHand:
                             ' the box paints over it. The path is reset so the box does not
                             ' include the shadow rectangle.
                             If .BackShadowWidth > 0 Then
-                                gq = cs
-                                gq.X = cs.X + .BackShadowWidth
-                                gq.Y = cs.Y + .BackShadowWidth
-                                pathBox.AddRectangle(gq)
-                                DrawGradientPath(g, pathBox, gq, Color.FromArgb(96, Color.Black), Color.FromArgb(96, Color.Black), 0)
+                                rcTextShadow = rcText
+                                rcTextShadow.X = rcText.X + .BackShadowWidth
+                                rcTextShadow.Y = rcText.Y + .BackShadowWidth
+                                pathBox.AddRectangle(rcTextShadow)
+                                DrawGradientPath(g, pathBox, rcTextShadow, Color.FromArgb(96, Color.Black), Color.FromArgb(96, Color.Black), 0)
                                 pathBox.Reset()
                             End If
-                            pathBox.AddRectangle(cs)
-                            DrawGradientPath(g, pathBox, cs, .BackFillStartColor, .BackFillEndColor, .BackGradientMode)
+                            pathBox.AddRectangle(rcText)
+                            DrawGradientPath(g, pathBox, rcText, .BackFillStartColor, .BackFillEndColor, .BackGradientMode)
 
                             If (Not pathBox Is Nothing) Then
                                 pathBox.Dispose()
@@ -718,7 +718,7 @@ ErrHand:
 
                         If .BorderWidth > 0 Then
                             Dim pen As New Pen(.BorderColor, .BorderWidth)
-                            g.DrawRectangle(pen, cs)
+                            g.DrawRectangle(pen, rcText)
                             If (Not pen Is Nothing) Then
                                 pen.Dispose()
                                 pen = Nothing
@@ -727,16 +727,16 @@ ErrHand:
 
                         Dim brush As New SolidBrush(.TextColor)
                         ' The text starts 1 px inside the box.
-                        g.DrawString(ck.Text, ck.Font, brush, cs.X + 1, cs.Y)
+                        g.DrawString(oAnnotation.Text, oAnnotation.Font, brush, rcText.X + 1, rcText.Y)
 
                         If (Not brush Is Nothing) Then
                             brush.Dispose()
-                            brush.Dispose()
+                            brush = Nothing
                         End If
                     End With
                 End If
             End If
-        Next 'ck
+        Next 'oAnnotation
         g.ResetClip()
     End Sub
 
