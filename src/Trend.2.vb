@@ -1,7 +1,7 @@
 Partial Public Class Trend
     Inherits System.Windows.Forms.UserControl
 
-    Private d As Integer
+    Private mi_XMinVarID As Integer
 
     ''' <summary>
     ''' All seven buffers are shaped (BufferSize, variable count). A zero size or no variables drops

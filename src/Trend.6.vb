@@ -26,31 +26,31 @@ Partial Public Class Trend
     ' The x value of the cursor date in the arbitrary time span.
 
     ' Working values kept between calls.
-    Private c As Integer
-    Private f As Integer
-    Private h As Integer
-    Private i As Double
-    Private j As Double
-    Private k As Double
-    Private l As Double
-    Private m As Double
-    Private n As Double
-    Private r As Double
-    Private s As Rectangle
-    Private cm As Integer
-    Private cn As Integer
-    Private co As Integer
-    Private cp As Integer
-    Private cw As Rectangle
-    Private ew As Double
-    Private ex As Double
-    Private fd As Integer
-    Private fe As Integer
-    Private ff As Integer
-    Private fg As Integer
-    Private fv As Double
-    Private ga As Integer
-    Private gb As Rectangle
+    Private mi_BufFullVarID As Integer
+    Private mi_XMinBufIndex As Integer
+    Private mi_XMinBufOffset As Integer
+    Private md_XMin As Double
+    Private md_MaxLastX As Double
+    Private md_StatSum As Double
+    Private md_StatVisibleSum As Double
+    Private md_SweepXDispMin As Double
+    Private md_SweepStartValue As Double
+    Private md_SweepStopValue As Double
+    Private mrc_SweepLine As Rectangle
+    Private mi_DispLatestBufIndex As Integer
+    Private mi_XMinSlot As Integer
+    Private mi_StatSlot As Integer
+    Private mi_VisibleStatSlot As Integer
+    Private mrc_SweepTrack As Rectangle
+    Private md_VarXMin As Double
+    Private md_VarLastX As Double
+    Private mi_LastXVarID As Integer
+    Private mi_StatBufIndex As Integer
+    Private mi_StatVarID As Integer
+    Private mi_SweepLoopID As Integer
+    Private md_SweepXDispMax As Double
+    Private mi_LatestBufIndex As Integer
+    Private mrc_SweepClient As Rectangle
 
 #End Region
 
@@ -355,15 +355,15 @@ Partial Public Class Trend
     Private Function GetDispLatestBufIndex(ByVal nVarID As Integer) As Integer
 
         ' Index minus 1 is because it is already return the next index.
-        cm = m_Vars.Item(nVarID).m_BufIndex - 1
+        mi_DispLatestBufIndex = m_Vars.Item(nVarID).m_BufIndex - 1
 
         ' It should not happend,
         ' If the condition is not suit in the input parameters.
-        If cm < 0 Then
-            cm = 0
+        If mi_DispLatestBufIndex < 0 Then
+            mi_DispLatestBufIndex = 0
         End If
 
-        Return (cm)
+        Return (mi_DispLatestBufIndex)
 
     End Function
 
@@ -372,12 +372,12 @@ Partial Public Class Trend
 
         Dim lb_IsBufferFull As Boolean
 
-        For c = 0 To m_Vars.Count - 1
-            If m_Vars.Item(c).m_IsBufferFull Then
+        For mi_BufFullVarID = 0 To m_Vars.Count - 1
+            If m_Vars.Item(mi_BufFullVarID).m_IsBufferFull Then
                 lb_IsBufferFull = True
                 Exit For
             End If
-        Next c
+        Next mi_BufFullVarID
 
         Return (lb_IsBufferFull)
 
@@ -392,25 +392,25 @@ Partial Public Class Trend
 
             ' All the sliders are not reach the right most yet.
             ' Or the scroll rond buffer is not full yet.
-            f = 0
-            h = 0
+            mi_XMinBufIndex = 0
+            mi_XMinBufOffset = 0
 
         Else
 
             ' The sliders are at the right most position or 
             ' the scroll rond buffer is full
-            f = GetDispLatestBufIndex(nVarID) - m_BufferSize + 1
-            h = m_BufferSize
+            mi_XMinBufIndex = GetDispLatestBufIndex(nVarID) - m_BufferSize + 1
+            mi_XMinBufOffset = m_BufferSize
 
         End If
 
-        cn = h + f
+        mi_XMinSlot = mi_XMinBufOffset + mi_XMinBufIndex
 
-        If cn > m_BufferSize - 1 Then
-            cn = cn - m_BufferSize
+        If mi_XMinSlot > m_BufferSize - 1 Then
+            mi_XMinSlot = mi_XMinSlot - m_BufferSize
         End If
 
-        Return (mi_XDataBuf(cn, nVarID))
+        Return (mi_XDataBuf(mi_XMinSlot, nVarID))
 
     End Function
 
@@ -418,18 +418,19 @@ Partial Public Class Trend
     Private Function GetXMin() As Double
 
         ' Default XMin.
-        i = GetXMinSingle(0)
+        md_XMin = GetXMinSingle(0)
 
-        ' GetXMinSingle works in f, h and cn, not d, so this loop counter survives the call. A
-        ' helper called from a loop over one of the shared working fields must not use that field.
-        For d = 1 To m_Vars.Count - 1
-            ew = GetXMinSingle(d)
-            If i > ew Then
-                i = ew
+        ' GetXMinSingle works in mi_XMinBufIndex, mi_XMinBufOffset and mi_XMinSlot, not
+        ' mi_XMinVarID, so this loop counter survives the call. A helper called from a loop over
+        ' one of the shared working fields must not use that field.
+        For mi_XMinVarID = 1 To m_Vars.Count - 1
+            md_VarXMin = GetXMinSingle(mi_XMinVarID)
+            If md_XMin > md_VarXMin Then
+                md_XMin = md_VarXMin
             End If
-        Next d
+        Next mi_XMinVarID
 
-        Return (i)
+        Return (md_XMin)
 
     End Function
 
@@ -438,33 +439,33 @@ Partial Public Class Trend
 
         ' Default LastX
         If Not (m_Pause) Then
-            j = m_Vars.Item(0).LastX
+            md_MaxLastX = m_Vars.Item(0).LastX
         Else
-            j = m_Vars.Item(0).m_tmpLastX
+            md_MaxLastX = m_Vars.Item(0).m_tmpLastX
         End If
 
         ' Get the maximum of the latest x value in all the variables.
-        For fd = 1 To m_Vars.Count - 1
+        For mi_LastXVarID = 1 To m_Vars.Count - 1
             If Not (m_Pause) Then
                 ' Not puased.
-                ex = m_Vars.Item(fd).LastX
+                md_VarLastX = m_Vars.Item(mi_LastXVarID).LastX
             Else
                 ' Puased.
-                ex = m_Vars.Item(fd).m_tmpLastX
+                md_VarLastX = m_Vars.Item(mi_LastXVarID).m_tmpLastX
             End If
-            If j < ex Then
-                j = ex
+            If md_MaxLastX < md_VarLastX Then
+                md_MaxLastX = md_VarLastX
             End If
-        Next fd
+        Next mi_LastXVarID
 
         ' The log is taken after the maximum is found. log10 keeps the order, so this is the same
         ' maximum in display units. ShowSweepXY compares it with mi_XDisplayMax.
         If m_XDataType > Trend.enumXDataType.NORMAL Then
             ' CONVERT TO A LOG VALUE
-            j = MyLog10(j)
+            md_MaxLastX = MyLog10(md_MaxLastX)
         End If
 
-        Return (j)
+        Return (md_MaxLastX)
 
     End Function
 
@@ -473,23 +474,23 @@ Partial Public Class Trend
     Private Sub GetMinMaxBufIndex(ByVal nVarID As Integer)
 
         ' Get display latest buffer index.
-        ga = GetDispLatestBufIndex(nVarID)
+        mi_LatestBufIndex = GetDispLatestBufIndex(nVarID)
 
         If Not m_Vars.Item(nVarID).m_IsBufferFull Then
 
-            ' Before the buffer wraps, slots 0 to ga are already in time order. An empty buffer
-            ' still yields the single slot 0.
+            ' Before the buffer wraps, slots 0 to mi_LatestBufIndex are already in time order. An
+            ' empty buffer still yields the single slot 0.
             mi_MinBufIndex = 0
-            mi_MaxBufIndex = ga
+            mi_MaxBufIndex = mi_LatestBufIndex
             mi_BufOffset = 0
 
         Else
 
-            ' Once full, the loop index runs from ga - size + 1 to ga and the offset adds size, so
-            ' each slot is visited once, oldest to newest. With size 5 and ga 2, indices -2 to 2
-            ' become slots 3, 4, 0, 1, 2 after wrapping.
-            mi_MinBufIndex = ga - m_BufferSize + 1
-            mi_MaxBufIndex = ga
+            ' Once full, the loop index runs from mi_LatestBufIndex - size + 1 to mi_LatestBufIndex
+            ' and the offset adds size, so each slot is visited once, oldest to newest. With size 5
+            ' and mi_LatestBufIndex 2, indices -2 to 2 become slots 3, 4, 0, 1, 2 after wrapping.
+            mi_MinBufIndex = mi_LatestBufIndex - m_BufferSize + 1
+            mi_MaxBufIndex = mi_LatestBufIndex
             mi_BufOffset = m_BufferSize
 
         End If
@@ -502,54 +503,54 @@ Partial Public Class Trend
         Dim varStatItem As VarItem
 
         ' Initialize the temp variables for statistic.
-        k = 0
+        md_StatSum = 0
 
         ' Get the minimum ahd maximum buffer index.
         GetMinMaxBufIndex(nVarID)
 
         varStatItem = m_Vars.Item(nVarID)
 
-        For fe = mi_MinBufIndex To mi_MaxBufIndex
+        For mi_StatBufIndex = mi_MinBufIndex To mi_MaxBufIndex
 
             ' The buffer index of the real allocated point.
-            co = mi_BufOffset + fe
+            mi_StatSlot = mi_BufOffset + mi_StatBufIndex
 
             ' If the index is out of the range when the scroll buffer is full,
             ' adjust the index.
-            If co > m_BufferSize - 1 Then
-                co = co - m_BufferSize
+            If mi_StatSlot > m_BufferSize - 1 Then
+                mi_StatSlot = mi_StatSlot - m_BufferSize
             End If
 
             ' Set the min and the max value in default.
-            If fe = mi_MinBufIndex Then
-                varStatItem.m_StatMax = mi_YDataBuf(co, nVarID)
-                varStatItem.m_StatMin = mi_YDataBuf(co, nVarID)
-                varStatItem.m_StatMaxToX = mi_XDataBuf(co, nVarID)
-                varStatItem.m_StatMinToX = mi_XDataBuf(co, nVarID)
+            If mi_StatBufIndex = mi_MinBufIndex Then
+                varStatItem.m_StatMax = mi_YDataBuf(mi_StatSlot, nVarID)
+                varStatItem.m_StatMin = mi_YDataBuf(mi_StatSlot, nVarID)
+                varStatItem.m_StatMaxToX = mi_XDataBuf(mi_StatSlot, nVarID)
+                varStatItem.m_StatMinToX = mi_XDataBuf(mi_StatSlot, nVarID)
             Else
 
                 ' Get the maximum value.
-                If mi_YDataBuf(co, nVarID) > varStatItem.m_StatMax Then
-                    varStatItem.m_StatMax = mi_YDataBuf(co, nVarID)
-                    varStatItem.m_StatMaxToX = mi_XDataBuf(co, nVarID)
+                If mi_YDataBuf(mi_StatSlot, nVarID) > varStatItem.m_StatMax Then
+                    varStatItem.m_StatMax = mi_YDataBuf(mi_StatSlot, nVarID)
+                    varStatItem.m_StatMaxToX = mi_XDataBuf(mi_StatSlot, nVarID)
                 End If
 
                 ' Get the minimum value.
-                If mi_YDataBuf(co, nVarID) < varStatItem.m_StatMin Then
-                    varStatItem.m_StatMin = mi_YDataBuf(co, nVarID)
-                    varStatItem.m_StatMinToX = mi_XDataBuf(co, nVarID)
+                If mi_YDataBuf(mi_StatSlot, nVarID) < varStatItem.m_StatMin Then
+                    varStatItem.m_StatMin = mi_YDataBuf(mi_StatSlot, nVarID)
+                    varStatItem.m_StatMinToX = mi_XDataBuf(mi_StatSlot, nVarID)
                 End If
 
             End If
 
             ' Get the average.
-            k = k + mi_YDataBuf(co, nVarID)
+            md_StatSum = md_StatSum + mi_YDataBuf(mi_StatSlot, nVarID)
 
-        Next fe
+        Next mi_StatBufIndex
 
-        ' The divisor is the point count: the buffer size when full, ga + 1 otherwise. It is never
-        ' zero, since the range always holds at least one slot.
-        varStatItem.m_StatAvg = k / (mi_MaxBufIndex - mi_MinBufIndex + 1)
+        ' The divisor is the point count: the buffer size when full, mi_LatestBufIndex + 1
+        ' otherwise. It is never zero, since the range always holds at least one slot.
+        varStatItem.m_StatAvg = md_StatSum / (mi_MaxBufIndex - mi_MinBufIndex + 1)
 
         varStatItem = Nothing
 
@@ -570,7 +571,7 @@ Partial Public Class Trend
         varStatItem.m_StatVisibleMin = 0
         varStatItem.m_StatVisibleAvg = 0
 
-        l = 0
+        md_StatVisibleSum = 0
         li_VisiblePtCnt = 0
 
         ' Get the minimum ahd maximum buffer index.
@@ -579,34 +580,34 @@ Partial Public Class Trend
         For li_BufIndex = mi_MinBufIndex To mi_MaxBufIndex
 
             ' The buffer index of the real allocated point.
-            cp = mi_BufOffset + li_BufIndex
+            mi_VisibleStatSlot = mi_BufOffset + li_BufIndex
 
             ' If the index is out of the range when the scroll buffer is full,
             ' adjust the index.
-            If cp > m_BufferSize - 1 Then
-                cp = cp - m_BufferSize
+            If mi_VisibleStatSlot > m_BufferSize - 1 Then
+                mi_VisibleStatSlot = mi_VisibleStatSlot - m_BufferSize
             End If
 
             ' The the point in current display range.
-            If mi_XDataBuf(cp, nVarID) >= nXDispMin And _
-               mi_XDataBuf(cp, nVarID) <= nXDispMax Then
+            If mi_XDataBuf(mi_VisibleStatSlot, nVarID) >= nXDispMin And _
+               mi_XDataBuf(mi_VisibleStatSlot, nVarID) <= nXDispMax Then
 
                 ' Both display limits are inclusive and are compared with the stored x values.
-                l = l + mi_YDataBuf(cp, nVarID)
+                md_StatVisibleSum = md_StatVisibleSum + mi_YDataBuf(mi_VisibleStatSlot, nVarID)
 
                 If li_VisiblePtCnt = 0 Then
-                    varStatItem.m_StatVisibleMax = mi_YDataBuf(cp, nVarID)
-                    varStatItem.m_StatVisibleMin = mi_YDataBuf(cp, nVarID)
+                    varStatItem.m_StatVisibleMax = mi_YDataBuf(mi_VisibleStatSlot, nVarID)
+                    varStatItem.m_StatVisibleMin = mi_YDataBuf(mi_VisibleStatSlot, nVarID)
                 Else
 
                     ' Get the maximum value.
-                    If mi_YDataBuf(cp, nVarID) > varStatItem.m_StatVisibleMax Then
-                        varStatItem.m_StatVisibleMax = mi_YDataBuf(cp, nVarID)
+                    If mi_YDataBuf(mi_VisibleStatSlot, nVarID) > varStatItem.m_StatVisibleMax Then
+                        varStatItem.m_StatVisibleMax = mi_YDataBuf(mi_VisibleStatSlot, nVarID)
                     End If
 
                     ' Get the minimum value.
-                    If mi_YDataBuf(cp, nVarID) < varStatItem.m_StatVisibleMin Then
-                        varStatItem.m_StatVisibleMin = mi_YDataBuf(cp, nVarID)
+                    If mi_YDataBuf(mi_VisibleStatSlot, nVarID) < varStatItem.m_StatVisibleMin Then
+                        varStatItem.m_StatVisibleMin = mi_YDataBuf(mi_VisibleStatSlot, nVarID)
                     End If
 
                 End If
@@ -618,7 +619,7 @@ Partial Public Class Trend
 
         ' Get the average vivible.
         If li_VisiblePtCnt > 0 Then
-            varStatItem.m_StatVisibleAvg = l / li_VisiblePtCnt
+            varStatItem.m_StatVisibleAvg = md_StatVisibleSum / li_VisiblePtCnt
         End If
 
         varStatItem = Nothing
@@ -718,7 +719,7 @@ Partial Public Class Trend
         Dim varItem As VarItem
 
         ' Clear the x, y data buffers.
-        On Error GoTo OONERR:
+        On Error GoTo errexit:
 
         ' ReDim without Preserve drops all buffered points and zero-fills the arrays, indexed as
         ' slot by variable. A zero size or an empty variable list leaves them Nothing, which
@@ -758,7 +759,7 @@ Partial Public Class Trend
         Next varItem
 
 ' Any error above lands here and skips the remaining state resets.
-OONERR:
+errexit:
 
     End Sub
 
@@ -782,9 +783,9 @@ OONERR:
                     ' m_XDisplayMin to m_XDisplayMax, brought up to date from the shown window first
                     ' and converted back after, so that a paint leaves the X fields as it found them.
                     X_Convert(False)
-                    For ff = 0 To m_Vars.Count - 1
-                        GetVisibleStatistic(ff, m_XDisplayMin, m_XDisplayMax)
-                    Next ff
+                    For mi_StatVarID = 0 To m_Vars.Count - 1
+                        GetVisibleStatistic(mi_StatVarID, m_XDisplayMin, m_XDisplayMax)
+                    Next mi_StatVarID
                     X_Convert(True)
 
                 End If
@@ -835,62 +836,62 @@ OONERR:
 
         '************** First Shot: Draw All Value Before The Sweep Line *************
         ' Set the min x value of the value before the sweep line.
-        m = mi_SpanValue
+        md_SweepXDispMin = mi_SpanValue
 
         ' Set the max x value of the value before the sweep line.
-        fv = m + (mi_XDisplayMax - mi_XDisplayMin)
+        md_SweepXDispMax = md_SweepXDispMin + (mi_XDisplayMax - mi_XDisplayMin)
 
         ' Get the latest sweep x value.
-        n = m
+        md_SweepStartValue = md_SweepXDispMin
 
         ' Get the max value of the latest x of all variables.
-        r = GetMaxLastX()
+        md_SweepStopValue = GetMaxLastX()
 
         ' Compare the latest x to the right side of x display max.
-        If r >= mi_XDisplayMax Then r = mi_XDisplayMax
+        If md_SweepStopValue >= mi_XDisplayMax Then md_SweepStopValue = mi_XDisplayMax
 
-        For fg = 0 To m_Vars.Count - 1
+        For mi_SweepLoopID = 0 To m_Vars.Count - 1
 
             If m_Orientation = Trend.enumOrientation.nHORZ Then
-                HShowXYDataSingle(g, fg, m, fv, n, r)
+                HShowXYDataSingle(g, mi_SweepLoopID, md_SweepXDispMin, md_SweepXDispMax, md_SweepStartValue, md_SweepStopValue)
             Else
-                VShowXYDataSingle(g, fg, m, fv, n, r)
+                VShowXYDataSingle(g, mi_SweepLoopID, md_SweepXDispMin, md_SweepXDispMax, md_SweepStartValue, md_SweepStopValue)
             End If
 
-        Next fg
+        Next mi_SweepLoopID
         '*************************************************************************
 
-        If r = mi_XDisplayMax Then
+        If md_SweepStopValue = mi_XDisplayMax Then
             '************ Second Shot: Draw All Value After The Sweep Line ***********
             ' Set the max x value of the value after the sweep line.
-            fv = mi_SpanValue
+            md_SweepXDispMax = mi_SpanValue
 
             ' Set the min x value of the value after the sweep line.
-            m = fv - (mi_XDisplayMax - mi_XDisplayMin)
+            md_SweepXDispMin = md_SweepXDispMax - (mi_XDisplayMax - mi_XDisplayMin)
 
             ' Get the latest sweep x value.
-            n = mi_XDisplayMax - (mi_XDisplayMax - mi_XDisplayMin)
+            md_SweepStartValue = mi_XDisplayMax - (mi_XDisplayMax - mi_XDisplayMin)
 
             ' Initialize the latest x equals to the max x.
-            r = fv
+            md_SweepStopValue = md_SweepXDispMax
 
-            For fg = 0 To m_Vars.Count - 1
+            For mi_SweepLoopID = 0 To m_Vars.Count - 1
 
                 If m_Orientation = Trend.enumOrientation.nHORZ Then
-                    HShowXYDataSingle(g, fg, m, fv, n, r)
+                    HShowXYDataSingle(g, mi_SweepLoopID, md_SweepXDispMin, md_SweepXDispMax, md_SweepStartValue, md_SweepStopValue)
                 Else
-                    VShowXYDataSingle(g, fg, m, fv, n, r)
+                    VShowXYDataSingle(g, mi_SweepLoopID, md_SweepXDispMin, md_SweepXDispMax, md_SweepStartValue, md_SweepStopValue)
                 End If
 
-            Next fg
+            Next mi_SweepLoopID
             '*************************************************************************
         End If
 
         ' Set the min x value of the value before the sweep line.
-        m = mi_SpanValue
+        md_SweepXDispMin = mi_SpanValue
 
         ' Set the max x value of the value before the sweep line.
-        fv = m + (mi_XDisplayMax - mi_XDisplayMin)
+        md_SweepXDispMax = md_SweepXDispMin + (mi_XDisplayMax - mi_XDisplayMin)
 
         ' Get the max value of the latest x of all variables.
         mi_SweepValue = GetMaxLastX()
@@ -899,10 +900,10 @@ OONERR:
         If mi_SweepValue >= mi_XDisplayMax Then mi_SweepValue = mi_XDisplayMax
 
         ' Get the div rectangle.
-        cw = m_Tracks.Item(0).Rect
+        mrc_SweepTrack = m_Tracks.Item(0).Rect
 
         ' Get the track client rectangle.
-        gb = m_Tracks.Item(0).ClientRect
+        mrc_SweepClient = m_Tracks.Item(0).ClientRect
 
 
         ' Change the pixel cordinate of the x to the traditional x coordinate to draw the sweep line.
@@ -913,70 +914,70 @@ OONERR:
                 ' The track rectangle maps the page span to span + range onto its width, centred
                 ' by half the line width. With Left 10, Width 200, span 200, range 100, sweep 250
                 ' and line width 2: 10 + 200 * 0.5 - 1 = 109.
-                s.X = CInt(cw.Left + cw.Width * (mi_SweepValue - m) / (fv - m) - m_SweepLineWidth / 2)
+                mrc_SweepLine.X = CInt(mrc_SweepTrack.Left + mrc_SweepTrack.Width * (mi_SweepValue - md_SweepXDispMin) / (md_SweepXDispMax - md_SweepXDispMin) - m_SweepLineWidth / 2)
             Else
-                s.X = CInt(cw.Right - cw.Width * (mi_SweepValue - m) / (fv - m) - m_SweepLineWidth / 2)
+                mrc_SweepLine.X = CInt(mrc_SweepTrack.Right - mrc_SweepTrack.Width * (mi_SweepValue - md_SweepXDispMin) / (md_SweepXDispMax - md_SweepXDispMin) - m_SweepLineWidth / 2)
             End If
 
             ' the sweep line x is on the left side of the track left side.
-            If s.Left < gb.Left Then
-                s.X = gb.Left
+            If mrc_SweepLine.Left < mrc_SweepClient.Left Then
+                mrc_SweepLine.X = mrc_SweepClient.Left
             End If
 
             ' the sweep line x is on the right side of the track right side.
-            If s.Left > gb.Right - m_SweepLineWidth Then
-                s.X = gb.Right - m_SweepLineWidth
+            If mrc_SweepLine.Left > mrc_SweepClient.Right - m_SweepLineWidth Then
+                mrc_SweepLine.X = mrc_SweepClient.Right - m_SweepLineWidth
             End If
 
-            s.Width = m_SweepLineWidth
+            mrc_SweepLine.Width = m_SweepLineWidth
 
             ' Set the pixel coordinate of the sweep line.
-            mi_SweepLinePos = s.Left
+            mi_SweepLinePos = mrc_SweepLine.Left
         Else
 
             ' Calculate the value of the sweep line y coordinate.
             If m_Direction = Trend.enumDirection.NORMAL Then
-                s.Y = CInt(cw.Top + cw.Height * (mi_SweepValue - m) / (fv - m) - m_SweepLineWidth / 2)
+                mrc_SweepLine.Y = CInt(mrc_SweepTrack.Top + mrc_SweepTrack.Height * (mi_SweepValue - md_SweepXDispMin) / (md_SweepXDispMax - md_SweepXDispMin) - m_SweepLineWidth / 2)
             Else
-                s.Y = CInt(cw.Bottom - cw.Height * (mi_SweepValue - m) / (fv - m) - m_SweepLineWidth / 2)
+                mrc_SweepLine.Y = CInt(mrc_SweepTrack.Bottom - mrc_SweepTrack.Height * (mi_SweepValue - md_SweepXDispMin) / (md_SweepXDispMax - md_SweepXDispMin) - m_SweepLineWidth / 2)
             End If
 
             ' the sweep line y is on the top side of the track top.
-            If s.Top < gb.Top Then
-                s.Y = gb.Top
+            If mrc_SweepLine.Top < mrc_SweepClient.Top Then
+                mrc_SweepLine.Y = mrc_SweepClient.Top
             End If
 
             ' the sweep line y is on the bottom side of the track bottom.
-            If s.Top > gb.Bottom - m_SweepLineWidth Then
-                s.Y = gb.Bottom - m_SweepLineWidth
+            If mrc_SweepLine.Top > mrc_SweepClient.Bottom - m_SweepLineWidth Then
+                mrc_SweepLine.Y = mrc_SweepClient.Bottom - m_SweepLineWidth
             End If
 
-            s.Height = m_SweepLineWidth
+            mrc_SweepLine.Height = m_SweepLineWidth
 
             ' Set the pixel coordinate of the sweep line.
-            mi_SweepLinePos = s.Top
+            mi_SweepLinePos = mrc_SweepLine.Top
 
         End If
 
         br = New SolidBrush(m_SweepLineColor)
 
         ' Draw all the sweep lines.
-        For fg = 0 To m_Tracks.Count - 1
+        For mi_SweepLoopID = 0 To m_Tracks.Count - 1
 
             ' Get the track client rectangle.
-            gb = m_Tracks.Item(fg).ClientRect
+            mrc_SweepClient = m_Tracks.Item(mi_SweepLoopID).ClientRect
             If m_Orientation = Trend.enumOrientation.nHORZ Then
-                s.Y = gb.Top
-                s.Height = gb.Height
+                mrc_SweepLine.Y = mrc_SweepClient.Top
+                mrc_SweepLine.Height = mrc_SweepClient.Height
             Else
-                s.X = gb.Left
-                s.Width = gb.Width
+                mrc_SweepLine.X = mrc_SweepClient.Left
+                mrc_SweepLine.Width = mrc_SweepClient.Width
             End If
 
             ' Draw all the sweep line
-            g.FillRectangle(br, s)
+            g.FillRectangle(br, mrc_SweepLine)
 
-        Next fg
+        Next mi_SweepLoopID
 
         If Not br Is Nothing Then
             br.Dispose()
