@@ -239,8 +239,8 @@ Partial Public Class Trend
                    If m_Orientation = TREND_CLICK.TREND_HORZ Then
                        ' The 10 by 8 px box is placed beside the band on the side TicMode
                        ' selects, TicOffset pixels away.
-                       rcYDisplaySld(0).Width = 10
-                       rcYDisplaySld(0).Height = 8
+                       rcYDisplaySld(0).Width = SLIDERSIZE1
+                       rcYDisplaySld(0).Height = SLIDERSIZE2
 
                        If itemY.TicMode = TREND_TIC.TREND_OUT Then
                            rcYDisplaySld(0).X = rcYRange.Left - itemY.TicOffset - rcYDisplaySld(0).Width
@@ -270,8 +270,8 @@ Partial Public Class Trend
                    Else
 
 
-                       rcYDisplaySld(0).Height = 10
-                       rcYDisplaySld(0).Width = 8
+                       rcYDisplaySld(0).Height = SLIDERSIZE1
+                       rcYDisplaySld(0).Width = SLIDERSIZE2
 
                        If itemY.TicMode = TREND_TIC.TREND_OUT Then
                            rcYDisplaySld(0).Y = rcYRange.Bottom + itemY.TicOffset

@@ -38,12 +38,12 @@ Partial Public Class Trend
         ' fill, so no stale corner survives.
         Static mo_BrokenPts(3) As Drawing.Point
         Dim bLastPtBroken As Boolean
-        Dim bXOutArea As Boolean 'x low/high is not in display area
-        Dim bYOutArea As Boolean
-        Dim bDescOutArea As Boolean 'x last > x max, x < x min---the line get out the draw area
+        Dim bLastInArea As Boolean ' the previous sample is inside the X display range
+        Dim bCurInArea As Boolean
+        Dim bSpansArea As Boolean 'x last > x max, x < x min---the line get out the draw area
         Dim tmpPen, tmpBorderPen, tmpShadowBorderPen As Pen
         Dim tmpSolidBrush As SolidBrush
-        Dim tmpBroken As Boolean
+        Dim bBrokenVar As Boolean
         Dim i As Integer
         Static nXRange As Double
         Dim tmpGraphPath As New GraphicsPath
@@ -122,16 +122,16 @@ Partial Public Class Trend
 
         ' StartPos and StopPos are fractions of the track width counted from the right edge.
         ' Example: Right 500, Width 400, StartPos 0.25 and StopPos 0.75 give 400 and 200, so
-        ' the draw area spans 200 pixels from X 200. After ordering, mi_rightPos holds the
+        ' the draw area spans 200 pixels from X 200. After ordering, mi_DataLeft holds the
         ' left edge.
-        mi_rightPos = mrc_Track.Right - CInt(m_Tracks(mi_TrackID).Scales(mi_ScaleID).StartPos * mrc_Track.Width)
-        mi_leftPos = mrc_Track.Right - CInt(m_Tracks(mi_TrackID).Scales(mi_ScaleID).StopPos * mrc_Track.Width)
-        If mi_rightPos > mi_leftPos Then
-            Swap(mi_rightPos, mi_leftPos)
+        mi_DataLeft = mrc_Track.Right - CInt(m_Tracks(mi_TrackID).Scales(mi_ScaleID).StartPos * mrc_Track.Width)
+        mi_DataRight = mrc_Track.Right - CInt(m_Tracks(mi_TrackID).Scales(mi_ScaleID).StopPos * mrc_Track.Width)
+        If mi_DataLeft > mi_DataRight Then
+            Swap(mi_DataLeft, mi_DataRight)
         End If
 
-        msr_drawArea.X = mi_rightPos
-        msr_drawArea.Width = mi_leftPos - mi_rightPos
+        msr_drawArea.X = mi_DataLeft
+        msr_drawArea.Width = mi_DataRight - mi_DataLeft
 
         tmpScaleItem = m_Tracks(mi_TrackID).Scales(mi_ScaleID)
 
@@ -160,8 +160,8 @@ Partial Public Class Trend
         mobj_LineColor = tmpVarItem.LineColor
         mb_AreaFill = tmpVarItem.AreaFill
 
-        md_Broken = tmpVarItem.SetPointValue
-        If mi_DataType <> 0 Then md_Broken = MyLog10(md_Broken)
+        md_SetPointValue = tmpVarItem.SetPointValue
+        If mi_DataType <> 0 Then md_SetPointValue = MyLog10(md_SetPointValue)
 
         mi_LineWidth = tmpVarItem.LineWidth
 
@@ -180,20 +180,18 @@ Partial Public Class Trend
         ' The pen always gets a width of at least 1, while line drawing is still skipped
         ' wherever mi_LineWidth is 0.
         If mi_LineWidth > 0 Then
-            mi_BakLineWidth = mi_LineWidth
+            mi_PenWidth = mi_LineWidth
         Else
-            mi_BakLineWidth = 1
+            mi_PenWidth = 1
         End If
-
-        '********save some real time var ****************
 
         tmpSolidBrush = New SolidBrush(mobj_PointFillStartColor)
 
-        tmpPen = New Pen(mobj_LineColor, mi_BakLineWidth)
+        tmpPen = New Pen(mobj_LineColor, mi_PenWidth)
 
         tmpBorderPen = New Pen(mobj_PointBorderColor, mi_PointBorderWidth)
 
-        tmpShadowBorderPen = New Pen(Color.FromArgb(CType(96, Byte), Color.Black), mi_PointBorderWidth)
+        tmpShadowBorderPen = New Pen(Color.FromArgb(96, Color.Black), mi_PointBorderWidth)
 
         tmpVarItem = Nothing
 
@@ -203,27 +201,25 @@ Partial Public Class Trend
             ' grow from. Without inversion md_MaxValue maps to the right edge and md_MinValue
             ' to the left, and Invert mirrors this. Clamping keeps a baseline outside the
             ' scale on the nearest edge.
-            mi_BrokenY = CInt(msr_drawArea.Right - ((md_MaxValue - md_Broken) * msr_drawArea.Width / md_Range))
+            mi_SetPointX = CInt(msr_drawArea.Right - ((md_MaxValue - md_SetPointValue) * msr_drawArea.Width / md_Range))
         Else
-            mi_BrokenY = CInt(msr_drawArea.Left + ((md_MaxValue - md_Broken) * msr_drawArea.Width / md_Range))
+            mi_SetPointX = CInt(msr_drawArea.Left + ((md_MaxValue - md_SetPointValue) * msr_drawArea.Width / md_Range))
         End If
 
-        If mi_BrokenY < msr_drawArea.Left Then
-            mi_BrokenY = msr_drawArea.Left
+        If mi_SetPointX < msr_drawArea.Left Then
+            mi_SetPointX = msr_drawArea.Left
         End If
 
-        If mi_BrokenY > msr_drawArea.Right Then
-            mi_BrokenY = msr_drawArea.Right
+        If mi_SetPointX > msr_drawArea.Right Then
+            mi_SetPointX = msr_drawArea.Right
         End If
 
-        '7 function
-        tmpBroken = IsBrokenVar(nVarID)
+        bBrokenVar = IsBrokenVar(nVarID)
 
         GetMinMaxBufIndex(nVarID)
 
         For i = mi_MinBufIndex To mi_MaxBufIndex
 
-            '----get broken y pos
             mi_tmpBufIndex2 = mi_BufOffset + i - 1
 
             ' The ring is unwrapped by a single subtraction, so mi_BufOffset + i must stay
@@ -247,12 +243,12 @@ Partial Public Class Trend
                 End If
 
                 ' This is True when the previous sample lies inside the displayed X range, and
-                ' bYOutArea is the same test for the current sample. bDescOutArea catches a
+                ' bCurInArea is the same test for the current sample. bSpansArea catches a
                 ' segment whose two ends lie beyond opposite limits. A segment is drawn when
                 ' any of the three holds.
-                bXOutArea = md_LastXData >= nXDispMin And md_LastXData <= nXDispMax
+                bLastInArea = md_LastXData >= nXDispMin And md_LastXData <= nXDispMax
 
-                If tmpBroken = True Then
+                If bBrokenVar = True Then
                     ' bLastPtBroken is refreshed only for variables that IsBrokenVar reports;
                     ' for all others it keeps its initial False. The raw X value is passed
                     ' here, not its logarithm.
@@ -279,16 +275,15 @@ Partial Public Class Trend
                 md_CurrentYData = MyLog10(mi_YDataBuf(mi_tmpBufIndex, nVarID))
             End If
 
-            bYOutArea = md_CurrentXData >= nXDispMin And md_CurrentXData <= nXDispMax
+            bCurInArea = md_CurrentXData >= nXDispMin And md_CurrentXData <= nXDispMax
 
             If i > mi_MinBufIndex Then
-                bDescOutArea = md_LastXData < nXDispMin And md_CurrentXData > nXDispMax _
+                bSpansArea = md_LastXData < nXDispMin And md_CurrentXData > nXDispMax _
                             Or md_CurrentXData < nXDispMin And md_LastXData > nXDispMax
             End If
 
-            If bXOutArea Or bYOutArea Or bDescOutArea Then
+            If bLastInArea Or bCurInArea Or bSpansArea Then
 
-                '5   function
                 If i > mi_MinBufIndex Then
                     If m_Direction = XTickDirection.eToLeft Then
                         mi_LastTmpY = CInt(msr_drawArea.Bottom - (msr_drawArea.Height * (nXDispMax - md_LastXData) / nXRange))
@@ -303,7 +298,7 @@ Partial Public Class Trend
                     End If
                 End If
 
-                '6  function , last x > max,current < min, can not get value from buffer
+                ' last x > max,current < min, can not get value from buffer
                 If m_Direction = XTickDirection.eToLeft Then
                     mi_tmpY = CInt(msr_drawArea.Bottom - (msr_drawArea.Height * (nXDispMax - md_CurrentXData) / nXRange))
                 Else
@@ -334,14 +329,14 @@ Partial Public Class Trend
                                 ' The black shadow at alpha 96 is drawn first, offset by
                                 ' mi_PointShadowWidth, so the marker covers all but its edge.
                                 If mi_PointShadowWidth > 0 Then
-                                    DrawPoint(g, mi_PointShape, mi_PointSize, Color.FromArgb(CType(96, Byte), Color.Black), Color.FromArgb(CType(96, Byte), Color.Black), 0, mi_PointBorderWidth, Color.FromArgb(CType(96, Byte), Color.Black), mi_tmpX + mi_PointShadowWidth, mi_tmpY + mi_PointShadowWidth)
+                                    DrawPoint(g, mi_PointShape, mi_PointSize, Color.FromArgb(96, Color.Black), Color.FromArgb(96, Color.Black), 0, mi_PointBorderWidth, Color.FromArgb(96, Color.Black), mi_tmpX + mi_PointShadowWidth, mi_tmpY + mi_PointShadowWidth)
                                 End If
                                 DrawPoint(g, mi_PointShape, mi_PointSize, mobj_PointFillStartColor, mobj_PointFillEndColor, mi_PointGradientMode, mi_PointBorderWidth, mobj_PointBorderColor, mi_tmpX, mi_tmpY)
                             End If
 
                         Else
 
-                            '2 function , draw area is not broken
+                            ' draw area is not broken
                             If bLastPtBroken = False And mb_AreaFill = True Then
 
 
@@ -349,13 +344,13 @@ Partial Public Class Trend
                                 ' baseline. It is skipped when both ends sit on the baseline,
                                 ' where it would have no area.
                                 mo_BrokenPts(0).Y = mi_LastTmpY
-                                mo_BrokenPts(0).X = mi_BrokenY
+                                mo_BrokenPts(0).X = mi_SetPointX
                                 mo_BrokenPts(1).Y = mi_LastTmpY
                                 mo_BrokenPts(1).X = mi_LastTmpX
                                 mo_BrokenPts(2).Y = mi_tmpY
                                 mo_BrokenPts(2).X = mi_tmpX
                                 mo_BrokenPts(3).Y = mi_tmpY
-                                mo_BrokenPts(3).X = mi_BrokenY
+                                mo_BrokenPts(3).X = mi_SetPointX
                                 If Not (mo_BrokenPts(1).X = mo_BrokenPts(0).X) Or Not (mo_BrokenPts(2).X = mo_BrokenPts(0).X) Then
                                     If mi_PointGradientMode = 0 Then
                                         g.FillPolygon(tmpSolidBrush, mo_BrokenPts)
@@ -392,8 +387,8 @@ Partial Public Class Trend
                             ' is drawn twice and ends up on top of the line that follows it.
                             If mi_PointShape > 0 Then
                                 If mi_PointShadowWidth > 0 Then
-                                    DrawPoint(g, mi_PointShape, mi_PointSize, Color.FromArgb(CType(96, Byte), Color.Black), Color.FromArgb(CType(96, Byte), Color.Black), 0, mi_PointBorderWidth, Color.FromArgb(CType(96, Byte), Color.Black), mi_LastTmpX + mi_PointShadowWidth, mi_LastTmpY + mi_PointShadowWidth)
-                                    DrawPoint(g, mi_PointShape, mi_PointSize, Color.FromArgb(CType(96, Byte), Color.Black), Color.FromArgb(CType(96, Byte), Color.Black), 0, mi_PointBorderWidth, Color.FromArgb(CType(96, Byte), Color.Black), mi_tmpX + mi_PointShadowWidth, mi_tmpY + mi_PointShadowWidth)
+                                    DrawPoint(g, mi_PointShape, mi_PointSize, Color.FromArgb(96, Color.Black), Color.FromArgb(96, Color.Black), 0, mi_PointBorderWidth, Color.FromArgb(96, Color.Black), mi_LastTmpX + mi_PointShadowWidth, mi_LastTmpY + mi_PointShadowWidth)
+                                    DrawPoint(g, mi_PointShape, mi_PointSize, Color.FromArgb(96, Color.Black), Color.FromArgb(96, Color.Black), 0, mi_PointBorderWidth, Color.FromArgb(96, Color.Black), mi_tmpX + mi_PointShadowWidth, mi_tmpY + mi_PointShadowWidth)
                                 End If
                                 DrawPoint(g, mi_PointShape, mi_PointSize, mobj_PointFillStartColor, mobj_PointFillEndColor, mi_PointGradientMode, mi_PointBorderWidth, mobj_PointBorderColor, mi_LastTmpX, mi_LastTmpY)
                                 DrawPoint(g, mi_PointShape, mi_PointSize, mobj_PointFillStartColor, mobj_PointFillEndColor, mi_PointGradientMode, mi_PointBorderWidth, mobj_PointBorderColor, mi_tmpX, mi_tmpY)
@@ -405,8 +400,6 @@ Partial Public Class Trend
 
                     Case 1
 
-                        '8
-                        '7
                         If i = mi_MinBufIndex Then
 
                             If mi_LineWidth > 0 Then
@@ -422,13 +415,13 @@ Partial Public Class Trend
                             If bLastPtBroken = False And mb_AreaFill = True Then
 
                                 mo_BrokenPts(0).Y = mi_LastTmpY
-                                mo_BrokenPts(0).X = mi_BrokenY
+                                mo_BrokenPts(0).X = mi_SetPointX
                                 mo_BrokenPts(1).Y = mo_BrokenPts(0).Y
                                 mo_BrokenPts(1).X = mi_LastTmpX
                                 mo_BrokenPts(2).Y = mi_tmpY
                                 mo_BrokenPts(2).X = mi_LastTmpX
                                 mo_BrokenPts(3).Y = mo_BrokenPts(2).Y
-                                mo_BrokenPts(3).X = mi_BrokenY
+                                mo_BrokenPts(3).X = mi_SetPointX
                                 If Not mo_BrokenPts(1).X = mo_BrokenPts(0).X Then
                                     If mi_PointGradientMode = 0 Then
                                         g.FillPolygon(tmpSolidBrush, mo_BrokenPts)
@@ -526,14 +519,12 @@ Partial Public Class Trend
 
                     Case 3
 
-                        '6
-                        '9--10
                         mo_BrokenPts(0).Y = CInt(mi_tmpY - (mi_PointSize / 2))
                         ' Bar graph: a bar from the baseline to the value, mi_PointSize thick
                         ' and centred on the sample's time position. Example: mi_tmpY 100 and
                         ' size 6 give a bar from 97 to 103. Points 1 and 3 copy points 0 and
                         ' 2, so the four points hold only two opposite corners.
-                        mo_BrokenPts(0).X = mi_BrokenY
+                        mo_BrokenPts(0).X = mi_SetPointX
                         mo_BrokenPts(2).Y = mo_BrokenPts(0).Y + mi_PointSize
                         mo_BrokenPts(2).X = mi_tmpX
                         mo_BrokenPts(1) = mo_BrokenPts(0)
@@ -557,7 +548,7 @@ Partial Public Class Trend
                                     tmpShadowRect.X = tmpRectangle.X + mi_PointShadowWidth
                                     tmpShadowRect.Y = tmpRectangle.Y + mi_PointShadowWidth
                                     tmpGraphPath.AddRectangle(tmpShadowRect)
-                                    DrawGradientPath(g, tmpGraphPath, tmpShadowRect, Color.FromArgb(CType(96, Byte), Color.Black), Color.FromArgb(CType(96, Byte), Color.Black), 0)
+                                    DrawGradientPath(g, tmpGraphPath, tmpShadowRect, Color.FromArgb(96, Color.Black), Color.FromArgb(96, Color.Black), 0)
                                     If mi_PointBorderWidth > 0 Then
                                         g.DrawPath(tmpShadowBorderPen, tmpGraphPath)
                                     End If
@@ -973,16 +964,16 @@ Partial Public Class Trend
 
                 ' On/off graphs print as an integer, whatever m_DigitalFormat says.
                 If tmpVarItem.GraphType = 2 Then
-                    ms_tmp = Format(tmpCurrentValue, "#0")
+                    ms_DigitalText = Format(tmpCurrentValue, "#0")
                 Else
-                    ms_tmp = Format(tmpCurrentValue, m_DigitalFormat)
+                    ms_DigitalText = Format(tmpCurrentValue, m_DigitalFormat)
                 End If
 
 
-                mi_DigitalX = tmpVarItem.DigitalX * .Width - g.MeasureString(ms_tmp, m_DigitalFont).Width / 2
-                mi_DigitalY = tmpVarItem.DigitalY * .Height - g.MeasureString(ms_tmp, m_DigitalFont).Height / 2
+                mi_DigitalX = tmpVarItem.DigitalX * .Width - g.MeasureString(ms_DigitalText, m_DigitalFont).Width / 2
+                mi_DigitalY = tmpVarItem.DigitalY * .Height - g.MeasureString(ms_DigitalText, m_DigitalFont).Height / 2
                 tmpBrush = New SolidBrush(tmpVarItem.DigitalColor)
-                g.DrawString(ms_tmp, m_DigitalFont, tmpBrush, mi_DigitalX, mi_DigitalY)
+                g.DrawString(ms_DigitalText, m_DigitalFont, tmpBrush, mi_DigitalX, mi_DigitalY)
 
                 If Not tmpBrush Is Nothing Then
                     tmpBrush.Dispose()
@@ -1003,7 +994,6 @@ Partial Public Class Trend
             Exit Sub
         End If
 
-        '5   function
         SetTrackRects()
 
         ' The order matters: the sliders are placed from the track rectangles just computed.
@@ -1081,23 +1071,23 @@ Partial Public Class Trend
 
             ' Only the size and the position across the track are set here; the position along
             ' the track is not.
-            mi_rcLeftSld.Height = CInt(10)
-            mi_rcLeftSld.Width = CInt(8)
+            mi_rcLeftSld.Height = SLIDERSIZE1
+            mi_rcLeftSld.Width = SLIDERSIZE2
             ' The sliders sit XTicOffset below the last track, or left of it in vertical
             ' orientation.
-            mi_rcLeftSld.Y = CInt(tmpRectangle.Bottom + m_Tracks(m_Tracks.Count - 1).XTicOffset)
+            mi_rcLeftSld.Y = tmpRectangle.Bottom + m_Tracks(m_Tracks.Count - 1).XTicOffset
 
-            mi_rcRightSld.Height = CInt(10)
-            mi_rcRightSld.Width = CInt(8)
+            mi_rcRightSld.Height = SLIDERSIZE1
+            mi_rcRightSld.Width = SLIDERSIZE2
             mi_rcRightSld.Y = mi_rcLeftSld.Top
         Else
 
-            mi_rcLeftSld.Height = CInt(8)
-            mi_rcLeftSld.Width = CInt(10)
-            mi_rcLeftSld.X = CInt(tmpRectangle.Left - m_Tracks(m_Tracks.Count - 1).XTicOffset - mi_rcLeftSld.Width)
+            mi_rcLeftSld.Height = SLIDERSIZE2
+            mi_rcLeftSld.Width = SLIDERSIZE1
+            mi_rcLeftSld.X = tmpRectangle.Left - m_Tracks(m_Tracks.Count - 1).XTicOffset - mi_rcLeftSld.Width
 
-            mi_rcRightSld.Height = CInt(8)
-            mi_rcRightSld.Width = CInt(10)
+            mi_rcRightSld.Height = SLIDERSIZE2
+            mi_rcRightSld.Width = SLIDERSIZE1
             mi_rcRightSld.X = mi_rcLeftSld.Left
         End If
 
