@@ -1,10 +1,6 @@
 Partial Public Class Trend
     Inherits System.Windows.Forms.UserControl
 
-    ' Collections
-
-    ' Data buffer
-
     Private Sub HShowXYDataSingle(ByVal g As Graphics, ByVal nVarID As Integer, ByVal nXDispMin As Double, ByVal nXDispMax As Double, ByVal nStartValue As Double, ByVal nStopValue As Double)
         ' Static locals keep their values between calls on the same control, so none can be
         ' relied on to start at zero. Each one read below is assigned earlier in the same
@@ -18,7 +14,6 @@ Partial Public Class Trend
         Static fSetPointValue As Double
         Static bInvert As Boolean
         Static nDataType As Integer
-        Static m_nLineWidth As Integer
         Static nLineWidth As Integer
         Static y_fillarea As Integer
         Static nPointShape As Integer
@@ -37,7 +32,7 @@ Partial Public Class Trend
         Static y0 As Integer
         Static x_next As Integer
         Static y_next As Integer
-        Static rcx As Rectangle
+        Static rcTrack As Rectangle
         Static m_rcData As Rectangle
         Static nData As Double
         Static nData2 As Double
@@ -52,7 +47,7 @@ Partial Public Class Trend
         Static m_nScaleID As Integer
 
         Dim bCurBrokenVar As Boolean
-        Dim Brush As SolidBrush
+        Dim myBrush As SolidBrush
         Dim myLeftPen As Pen
         Dim myMiddlePen As Pen
         Dim myMiddlePenShadow As Pen
@@ -65,14 +60,14 @@ Partial Public Class Trend
         Dim y_close As Integer
         Dim y_high As Integer
         Dim y_low As Integer
-        Dim bStep As Boolean
+        Dim bRising As Boolean
 
         Dim bCurBrokenX As Boolean
         Dim bCurVisible As Boolean
 
-        Dim bDispVSub As Boolean
-        Dim bDispWSub As Boolean
-        Dim bDispVWSub As Boolean
+        Dim bSpansForward As Boolean
+        Dim bSpansBackward As Boolean
+        Dim bSpansArea As Boolean
 
         ' Nothing is drawn for a track without scales, a variable with no buffered samples, or
         ' a hidden variable.
@@ -94,7 +89,7 @@ Partial Public Class Trend
             m_nScaleID = m_Tracks.Item(m_nTrackID).Scales.Count - 1
         End If
 
-        rcx = m_Tracks.Item(m_nTrackID).Rect
+        rcTrack = m_Tracks.Item(m_nTrackID).Rect
         m_rcClientRect = m_Tracks.Item(m_nTrackID).ClientRect
         m_rcClient = m_rcClientRect
         ' When the drawing range differs from the display window, the clip narrows to the part
@@ -102,11 +97,11 @@ Partial Public Class Trend
         ' points.
         If (nStartValue <> nXDispMin) Or (nStopValue <> nXDispMax) Then
             If m_Direction = DisplayDirection.L2R Then
-                m_rcClient.X = rcx.Right - rcx.Width * (nXDispMax - nStartValue) / m_nXDispRange
-                m_rcClient.Width = rcx.Right - rcx.Width * (nXDispMax - nStopValue) / m_nXDispRange - m_rcClient.Left
+                m_rcClient.X = rcTrack.Right - rcTrack.Width * (nXDispMax - nStartValue) / m_nXDispRange
+                m_rcClient.Width = rcTrack.Right - rcTrack.Width * (nXDispMax - nStopValue) / m_nXDispRange - m_rcClient.Left
             Else
-                m_rcClient.X = rcx.Left + rcx.Width * (nXDispMax - nStopValue) / m_nXDispRange
-                m_rcClient.Width = rcx.Left + rcx.Width * (nXDispMax - nStartValue) / m_nXDispRange - m_rcClient.X
+                m_rcClient.X = rcTrack.Left + rcTrack.Width * (nXDispMax - nStopValue) / m_nXDispRange
+                m_rcClient.Width = rcTrack.Left + rcTrack.Width * (nXDispMax - nStartValue) / m_nXDispRange - m_rcClient.X
             End If
 
             ' The narrowed clip is kept within the track's client rectangle.
@@ -117,12 +112,12 @@ Partial Public Class Trend
 
         g.SetClip(m_rcClient)
 
-        m_rcData = rcx
+        m_rcData = rcTrack
         ' StartPos and StopPos are fractions of the track height and may come in either order.
         ' For example, 0.8 and 0.2 on a 100-pixel track at top 0 give 80 and 20, which are
         ' swapped to 20..80.
-        nDataTop = rcx.Top + CInt(m_Tracks.Item(m_nTrackID).Scales.Item(m_nScaleID).StartPos * rcx.Height)
-        nDataBottom = rcx.Top + CInt(m_Tracks.Item(m_nTrackID).Scales.Item(m_nScaleID).StopPos * rcx.Height)
+        nDataTop = rcTrack.Top + CInt(m_Tracks.Item(m_nTrackID).Scales.Item(m_nScaleID).StartPos * rcTrack.Height)
+        nDataBottom = rcTrack.Top + CInt(m_Tracks.Item(m_nTrackID).Scales.Item(m_nScaleID).StopPos * rcTrack.Height)
         If nDataTop > nDataBottom Then
             Swap(nDataTop, nDataBottom)
         End If
@@ -159,7 +154,7 @@ Partial Public Class Trend
             nPointBorderColor = .PointBorderColor
             nPointShadowWidth = .PointShadowWidth
 
-            Brush = New SolidBrush(nPointStartColor)
+            myBrush = New SolidBrush(nPointStartColor)
 
             ' A line width of zero or less still gets a 1-pixel pen, but every line stroke
             ' below is skipped for those widths.
@@ -180,12 +175,6 @@ Partial Public Class Trend
 
         If y_fillarea < m_rcData.Top Then y_fillarea = m_rcData.Top
         If y_fillarea > m_rcData.Bottom Then y_fillarea = m_rcData.Bottom
-
-        If nLineWidth > 0 Then
-            m_nLineWidth = nLineWidth
-        Else
-            m_nLineWidth = 1
-        End If
 
         ' bCurBrokenX is only evaluated for variables flagged as broken. Otherwise it stays
         ' False and no segment is skipped as a gap.
@@ -240,15 +229,15 @@ Partial Public Class Trend
             bNextVisible = (nNext >= nXDispMin) And (nNext <= nXDispMax)
 
             If i > mi_MinBufIndex Then
-                bDispVSub = (nData < nXDispMin) And (nNext > nXDispMax)
-                bDispWSub = (nNext < nXDispMin) And (nData > nXDispMax)
-                bDispVWSub = (bDispVSub Or bDispWSub)
+                bSpansForward = (nData < nXDispMin) And (nNext > nXDispMax)
+                bSpansBackward = (nNext < nXDispMin) And (nData > nXDispMax)
+                bSpansArea = (bSpansForward Or bSpansBackward)
             End If
 
             ' A segment is drawn when either end lies inside the X window. It is also drawn
             ' when it spans the whole window with both ends outside, e.g. window 10..100 with
             ' samples at 5 and 120. The clip region trims whatever falls outside.
-            If bCurVisible Or bNextVisible Or bDispVWSub Then
+            If bCurVisible Or bNextVisible Or bSpansArea Then
                 If i > mi_MinBufIndex Then
                     If m_Direction = DisplayDirection.L2R Then
                         ' L2R puts nXDispMax at the right edge; the other direction puts it at
@@ -327,8 +316,8 @@ Partial Public Class Trend
                                 ' skipped.
                                 If (m_PolyPts(1).Y <> m_PolyPts(0).Y) Or (m_PolyPts(2).Y <> m_PolyPts(0).Y) Then
 
-                                    If nPointGradientMode = 0 Then
-                                        g.FillPolygon(Brush, m_PolyPts)
+                                    If nPointGradientMode = PointGradientMode.NONE Then
+                                        g.FillPolygon(myBrush, m_PolyPts)
                                     Else
                                         myGradientPathF.AddPolygon(m_PolyPts)
 
@@ -416,8 +405,8 @@ Partial Public Class Trend
                                 ' The fill is skipped when the held value sits on the
                                 ' baseline.
                                 If m_PolyPts(1).Y <> m_PolyPts(0).Y Then
-                                    If nPointGradientMode = 0 Then
-                                        g.FillPolygon(Brush, m_PolyPts)
+                                    If nPointGradientMode = PointGradientMode.NONE Then
+                                        g.FillPolygon(myBrush, m_PolyPts)
                                     Else
                                         myGradientPathF.AddPolygon(m_PolyPts)
 
@@ -499,8 +488,8 @@ Partial Public Class Trend
                         If m_PolyPts(2).Y <> m_PolyPts(0).Y Then
                             myRectF = GetRectByPt(m_PolyPts)
 
-                            If nPointGradientMode = 0 Then
-                                g.FillRectangle(Brush, myRectF)
+                            If nPointGradientMode = PointGradientMode.NONE Then
+                                g.FillRectangle(myBrush, myRectF)
                                 If (nPointBorderWidth > 0) Then
                                     g.DrawRectangle(myMiddlePen, myRectF)
                                 End If
@@ -566,12 +555,12 @@ Partial Public Class Trend
                         ' A close at or above the open counts as rising. The body then runs
                         ' from the close down to the open.
                         If mi_CandleCloseBuf(nCurOffset1, nVarID) >= mi_CandleOpenBuf(nCurOffset1, nVarID) Then
-                            bStep = True
+                            bRising = True
                         Else
-                            bStep = False
+                            bRising = False
                         End If
 
-                        If bStep Then
+                        If bRising Then
                             myRectF.Y = y_close
                             myRectF.Height = y_open - y_close
                         Else
@@ -586,7 +575,7 @@ Partial Public Class Trend
                         myRectF.X = x_next - nPointSize / 2
                         myRectF.Width = nPointSize
 
-                        DrawCandleBar(g, x_next, myRectF, y_high, y_low, bStep, nPointStartColor, nPointEndColor)
+                        DrawCandleBar(g, x_next, myRectF, y_high, y_low, bRising, nPointStartColor, nPointEndColor)
                 End Select
             End If
         Next
@@ -601,9 +590,9 @@ Partial Public Class Trend
             myGradientPathF = Nothing
         End If
 
-        If Not (Brush Is Nothing) Then
-            Brush.Dispose()
-            Brush = Nothing
+        If Not (myBrush Is Nothing) Then
+            myBrush.Dispose()
+            myBrush = Nothing
         End If
 
         If Not (myLeftPen Is Nothing) Then
@@ -624,27 +613,27 @@ Partial Public Class Trend
 
     ''' <summary>
     ''' Draws one candlestick centred at nX, with wicks from nMax to the body top and from the
-    ''' body bottom to nMin. Rising candles (nFlag) are outlined in nTrueColor; falling ones are
-    ''' filled with nFalseColor.
+    ''' body bottom to nMin. Rising candles (bRising) are outlined in nRisingColor; falling ones are
+    ''' filled with nFallingColor.
     ''' </summary>
     Private Sub DrawCandleBar(ByVal g As Graphics, ByVal nX As Integer, ByVal rcBar As Rectangle, ByVal nMax As Integer, ByVal nMin As Integer, _
-                       ByVal nFlag As Boolean, ByVal nTrueColor As System.Drawing.Color, ByVal nFalseColor As System.Drawing.Color)
-        Dim aTextBrush As SolidBrush
+                       ByVal bRising As Boolean, ByVal nRisingColor As System.Drawing.Color, ByVal nFallingColor As System.Drawing.Color)
+        Dim aBodyBrush As SolidBrush
         Dim aCandlePen As Pen
-        If nFlag Then
-            aCandlePen = New Pen(nTrueColor)
+        If bRising Then
+            aCandlePen = New Pen(nRisingColor)
             g.DrawRectangle(aCandlePen, rcBar)
             g.DrawLine(aCandlePen, nX, nMax, nX, rcBar.Top)
             g.DrawLine(aCandlePen, nX, rcBar.Bottom, nX, nMin)
         Else
-            aCandlePen = New Pen(nFalseColor)
+            aCandlePen = New Pen(nFallingColor)
             g.DrawLine(aCandlePen, nX, nMax, nX, rcBar.Top)
             g.DrawLine(aCandlePen, nX, rcBar.Bottom, nX, nMin)
-            aTextBrush = New SolidBrush(nFalseColor)
-            g.FillRectangle(aTextBrush, rcBar)
-            If Not (aTextBrush Is Nothing) Then
-                aTextBrush.Dispose()
-                aTextBrush = Nothing
+            aBodyBrush = New SolidBrush(nFallingColor)
+            g.FillRectangle(aBodyBrush, rcBar)
+            If Not (aBodyBrush Is Nothing) Then
+                aBodyBrush.Dispose()
+                aBodyBrush = Nothing
             End If
         End If
         If Not (aCandlePen Is Nothing) Then

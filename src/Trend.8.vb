@@ -315,7 +315,7 @@ Partial Public Class Trend
 
                 Select Case mi_GraphType
 
-                    Case 0
+                    Case GraphType.DOT
 
                         ' A lone first sample has no segment, so it is shown as a square dot
                         ' the size of the line width.
@@ -352,7 +352,7 @@ Partial Public Class Trend
                                 mo_BrokenPts(3).Y = mi_tmpY
                                 mo_BrokenPts(3).X = mi_SetPointX
                                 If Not (mo_BrokenPts(1).X = mo_BrokenPts(0).X) Or Not (mo_BrokenPts(2).X = mo_BrokenPts(0).X) Then
-                                    If mi_PointGradientMode = 0 Then
+                                    If mi_PointGradientMode = PointGradientMode.NONE Then
                                         g.FillPolygon(tmpSolidBrush, mo_BrokenPts)
                                     Else
                                         tmpGraphPath.AddPolygon(mo_BrokenPts)
@@ -398,7 +398,7 @@ Partial Public Class Trend
 
                         Exit Select
 
-                    Case 1
+                    Case GraphType.STEP
 
                         If i = mi_MinBufIndex Then
 
@@ -423,7 +423,7 @@ Partial Public Class Trend
                                 mo_BrokenPts(3).Y = mo_BrokenPts(2).Y
                                 mo_BrokenPts(3).X = mi_SetPointX
                                 If Not mo_BrokenPts(1).X = mo_BrokenPts(0).X Then
-                                    If mi_PointGradientMode = 0 Then
+                                    If mi_PointGradientMode = PointGradientMode.NONE Then
                                         g.FillPolygon(tmpSolidBrush, mo_BrokenPts)
                                     Else
                                         tmpGraphPath.AddPolygon(mo_BrokenPts)
@@ -450,7 +450,7 @@ Partial Public Class Trend
 
                         Exit Select
 
-                    Case 2
+                    Case GraphType.DOTLINE
 
                         ' On/off graph: the scale is ignored. A raw value of 0 sits 10 pixels
                         ' inside the left edge, and any other value sits 10 pixels inside the
@@ -517,7 +517,7 @@ Partial Public Class Trend
 
                         Exit Select
 
-                    Case 3
+                    Case GraphType.BAR
 
                         mo_BrokenPts(0).Y = CInt(mi_tmpY - (mi_PointSize / 2))
                         ' Bar graph: a bar from the baseline to the value, mi_PointSize thick
@@ -534,7 +534,7 @@ Partial Public Class Trend
                         If Not (mo_BrokenPts(2).X = mo_BrokenPts(0).X) Then
 
                             tmpRectangle = GetRectByPt(mo_BrokenPts)
-                            If mi_PointGradientMode = 0 Then
+                            If mi_PointGradientMode = PointGradientMode.NONE Then
                                 g.FillRectangle(tmpSolidBrush, tmpRectangle)
                                 If mi_PointBorderWidth > 0 Then
                                     g.DrawRectangle(tmpBorderPen, tmpRectangle)
@@ -963,7 +963,7 @@ Partial Public Class Trend
 
 
                 ' On/off graphs print as an integer, whatever m_DigitalFormat says.
-                If tmpVarItem.GraphType = 2 Then
+                If tmpVarItem.GraphType = GraphType.DOTLINE Then
                     ms_DigitalText = Format(tmpCurrentValue, "#0")
                 Else
                     ms_DigitalText = Format(tmpCurrentValue, m_DigitalFormat)
