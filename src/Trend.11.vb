@@ -63,7 +63,7 @@ Partial Public Class Trend
                 End If
             End If
 
-            If Me.m_XDataType = 0 Then
+            If Me.m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                 For i = 0 To nbigtic
                     ' Width * i is divided with /, which gives a Double, so each tick is rounded
                     ' on its own and rounding error does not build up. Example: a width of 203
@@ -196,7 +196,7 @@ Partial Public Class Trend
                 End If
             End If
 
-            If Me.m_XDataType = 0 Then
+            If Me.m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                 For i = 0 To nbigtic
                     ny = CInt(nRect.Top + (nRect.Height * i) / nbigtic)
                     ' In this branch ny, ny1, ny3 and nv1 all hold the tick's y. nx and nx3 hold
@@ -357,7 +357,7 @@ Partial Public Class Trend
                     End If
                 End If
 
-                If Me.m_Tracks(nTrackID).Scales.Item(k).DataType = 0 Then
+                If Me.m_Tracks(nTrackID).Scales.Item(k).DataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                     For i = 0 To nbigtic
                         ny = CInt(sRect.Top + (sRect.Height * i) / nbigtic)
                         nv1 = ny
@@ -461,7 +461,7 @@ Partial Public Class Trend
                     End If
                 End If
 
-                If Me.m_Tracks(nTrackID).Scales.Item(k).DataType = 0 Then
+                If Me.m_Tracks(nTrackID).Scales.Item(k).DataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                     For i = 0 To nbigtic
                         nx = CInt(sRect.Left + (sRect.Width * i) / nbigtic)
                         nx1 = nx

@@ -169,7 +169,7 @@ Partial Public Class Trend
             mi_StaticImage = New Bitmap(Me.Width, Me.Height)
             ' The cursor backup image is allocated only when a data cursor mode is active;
             ' otherwise an old one is dropped, and the DataCursorMode setter makes it anew.
-            If m_DataCursorMode > 0 Then
+            If m_DataCursorMode > TREND_CURSOR.TREND_NONE Then
                 If Not mi_BeforeDataCursorImage Is Nothing Then mi_BeforeDataCursorImage.Dispose()
                 mi_BeforeDataCursorImage = New Bitmap(Me.Width, Me.Height)
             ElseIf Not mi_BeforeDataCursorImage Is Nothing Then
@@ -322,7 +322,7 @@ L0:
             mi_MouseClick = 4
         ElseIf m_ClickTrackID > -1 Then
             If e.Button = Windows.Forms.MouseButtons.Left Then
-                If m_DataCursorMode > 0 Then
+                If m_DataCursorMode > TREND_CURSOR.TREND_NONE Then
                     mi_MouseClick = 5
                     ShowMouseCursorLine(e)
                 End If
@@ -597,7 +597,7 @@ L0:
                 ' Page keys move both the cursor and the window by one full window width. For
                 ' example, window 100..200 and cursor 150 give cursor near 50 and window
                 ' 0..100, unless clamped at XMin.
-                Dim Index As Integer = GetIndexByCursorX(If(m_XDataType = 0, m_DataCursorX - XDisplaySize, MyLog10(m_DataCursorX - XDisplaySize)), 0)
+                Dim Index As Integer = GetIndexByCursorX(If(m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR, m_DataCursorX - XDisplaySize, MyLog10(m_DataCursorX - XDisplaySize)), 0)
                 m_DataCursorX = mi_XDataBuf(Index, 0)
                 XMin = m_XDisplayMin - XDisplaySize
                 If XMin < m_XMin Then XMin = m_XMin
@@ -608,7 +608,7 @@ L0:
 
                 Dim XMin, XMax, XDisplaySize As Double
                 XDisplaySize = m_XDisplayMax - m_XDisplayMin
-                Dim Index As Integer = GetIndexByCursorX(If(m_XDataType = 0, m_DataCursorX + XDisplaySize, MyLog10(m_DataCursorX + XDisplaySize)), 0)
+                Dim Index As Integer = GetIndexByCursorX(If(m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR, m_DataCursorX + XDisplaySize, MyLog10(m_DataCursorX + XDisplaySize)), 0)
                 m_DataCursorX = mi_XDataBuf(Index, 0)
                 XMax = m_XDisplayMax + XDisplaySize
                 If XMax > m_XMax Then XMax = m_XMax

@@ -75,7 +75,7 @@ errexit:
         g.Dispose()
         g = Nothing
 
-        If m_DataCursorMode > 0 Then
+        If m_DataCursorMode > TREND_CURSOR.TREND_NONE Then
             MakeDataCursorImage()
         End If
 
@@ -110,7 +110,7 @@ errexit:
         Dim nCursorYValue As Double
         On Error GoTo errexit
 
-        If m_DataCursorMode = 0 Then Exit Function
+        If m_DataCursorMode = TREND_CURSOR.TREND_NONE Then Exit Function
 
         If nVarID < 0 Or nVarID > m_Vars.Count - 1 Then
             Exit Function
@@ -118,15 +118,15 @@ errexit:
 
         If mi_YDataBuf Is Nothing Then Exit Function
 
-        nLowIndex = GetIndexByCursorX(If(m_XDataType = 0, m_DataCursorX, MyLog10(m_DataCursorX)), nVarID)
+        nLowIndex = GetIndexByCursorX(If(m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR, m_DataCursorX, MyLog10(m_DataCursorX)), nVarID)
 
-        If m_Tracks.Item(m_Vars.Item(nVarID).TrackID).Scales.Item(m_Vars.Item(nVarID).ScaleID).DataType = 0 Then
+        If m_Tracks.Item(m_Vars.Item(nVarID).TrackID).Scales.Item(m_Vars.Item(nVarID).ScaleID).DataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
             nLowYValue = mi_YDataBuf(nLowIndex, nVarID)
         Else
             nLowYValue = MyLog10(mi_YDataBuf(nLowIndex, nVarID))
         End If
 
-        If m_XDataType = 0 Then
+        If m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
             nLowXValue = mi_XDataBuf(nLowIndex, nVarID)
             mi_DataCursorX = m_DataCursorX
         Else
@@ -134,7 +134,7 @@ errexit:
             mi_DataCursorX = MyLog10(m_DataCursorX)
         End If
 
-        If m_DataCursorMode = 1 Then
+        If m_DataCursorMode = TREND_CURSOR.TREND_MULTILINE Then
             ' Before the first sample or after the latest one there is no neighbour, so the
             ' nearest stored value is returned unchanged.
             If nLowIndex = 0 And mi_DataCursorX < nLowXValue Then
@@ -152,13 +152,13 @@ errexit:
                     nHighIndex = nLowIndex - 1
                 End If
 
-                If m_Tracks.Item(m_Vars.Item(nVarID).TrackID).Scales.Item(m_Vars.Item(nVarID).ScaleID).DataType = 0 Then
+                If m_Tracks.Item(m_Vars.Item(nVarID).TrackID).Scales.Item(m_Vars.Item(nVarID).ScaleID).DataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                     nHighYValue = mi_YDataBuf(nHighIndex, nVarID)
                 Else
                     nHighYValue = MyLog10(mi_YDataBuf(nHighIndex, nVarID))
                 End If
 
-                If m_XDataType = 0 Then
+                If m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                     nHighXValue = mi_XDataBuf(nHighIndex, nVarID)
                 Else
                     nHighXValue = MyLog10(mi_XDataBuf(nHighIndex, nVarID))
@@ -188,7 +188,7 @@ errexit:
             nCursorYValue = nLowYValue
         End If
 
-        If m_Tracks.Item(m_Vars.Item(nVarID).TrackID).Scales.Item(m_Vars.Item(nVarID).ScaleID).DataType > 0 Then
+        If m_Tracks.Item(m_Vars.Item(nVarID).TrackID).Scales.Item(m_Vars.Item(nVarID).ScaleID).DataType > TREND_DATATYPE.TREND_DATA_LINEAR Then
             ' A log scale is interpolated on log values, so the result is raised back to a linear
             ' value here.
             nCursorYValue = 10 ^ nCursorYValue
@@ -210,7 +210,7 @@ errexit:
 
         On Error GoTo errexit
 
-        If m_DataCursorMode = 0 Then Exit Function
+        If m_DataCursorMode = TREND_CURSOR.TREND_NONE Then Exit Function
 
         If nVarID < 0 Or nVarID > m_Vars.Count - 1 Then
             Exit Function
@@ -218,7 +218,7 @@ errexit:
 
         If mi_CandleCloseBuf Is Nothing Then Exit Function
 
-        If m_XDataType = 0 Then
+        If m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
             mi_DataCursorX = m_DataCursorX
         Else
             mi_DataCursorX = MyLog10(m_DataCursorX)

@@ -10,7 +10,6 @@ Imports System.Drawing.Imaging
 Imports System.Drawing.Text
 Imports System.Windows.Forms
 Imports System.Windows.Forms.Design
-Imports TALSALIA.Win.TrendComponent.Win32API.FontNames
 
 #End Region
 
@@ -252,7 +251,6 @@ Partial Public Class Trend
 
     '==============================X-Axis============================
 
-    ' [1] XMax
     <DefaultValue(20.0)> _
     Public Property XMax() As Double
         Get
@@ -278,7 +276,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [2] XMin
     <DefaultValue(0.0)> _
     Public Property XMin() As Double
         Get
@@ -299,7 +296,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [4] XDisplayMax
     <DefaultValue(20.0)> _
     Public Property XDisplayMax() As Double
         Get
@@ -317,7 +313,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [5]XDisplayMin
     <DefaultValue(0.0)> _
     Public Property XDisplayMin() As Double
         Get
@@ -335,7 +330,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [6]
     <DefaultValue(0)> _
     Public Property XDataType() As Integer
         Get
@@ -347,7 +341,7 @@ Partial Public Class Trend
             m_XDataType = Value
             ' A non-zero X data type forces GridMove off. Switching back to 0 does not turn it on
             ' again.
-            If m_XDataType > 0 Then m_GridMove = False
+            If m_XDataType > TREND_DATATYPE.TREND_DATA_LINEAR Then m_GridMove = False
             X_Convert(True)
             SetXDisplaySld()
             If m_AutoRedraw Then
@@ -356,7 +350,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [12]
     <DefaultValue(5)> _
     Public Property XMajorTicNum() As Integer
         Get
@@ -386,7 +379,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [15]
     Public Property XLabelColor() As System.Drawing.Color
         Get
             Return m_XLabelColor
@@ -417,7 +409,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [19]
     <DefaultValue(True)> _
     Public Property XLabelVisible() As Boolean
         Get
@@ -432,7 +423,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [20]
     <DefaultValue(2)> _
     Public Property XLabelAlign() As Integer
         Get
@@ -479,7 +469,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [22]
     <DefaultValue(7)> _
     Public Property MajorTicLen() As Integer
         Get
@@ -507,7 +496,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [23.1]
     <DefaultValue(True)> _
     Public Property XGridVisible() As Boolean
         Get
@@ -520,7 +508,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [23.2]
     <DefaultValue(2)> _
     Public Property GridStyle() As Integer
         Get
@@ -535,7 +522,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [23.3]
     Public Property GridColor() As System.Drawing.Color
         Get
             Return m_GridColor
@@ -547,7 +533,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [23.4]
     <DefaultValue(True)> _
     Public Property GridMove() As Boolean
         Get
@@ -558,11 +543,10 @@ Partial Public Class Trend
             m_GridMove = Value
             ' The requested value is stored and then overridden, so GridMove stays False in
             ' display mode 1 or with a non-zero XDataType, even when True is assigned.
-            If m_DisplayMode = 1 Or m_XDataType > 0 Then m_GridMove = False
+            If m_DisplayMode = 1 Or m_XDataType > TREND_DATATYPE.TREND_DATA_LINEAR Then m_GridMove = False
             If m_AutoRedraw = True Then Refresh()
         End Set
     End Property
-    ' [23.5]
     <DefaultValue(False)> _
     Public Property GridFore() As Boolean
         Get
@@ -575,7 +559,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [24.1]
     <DefaultValue(0)> _
     Public Property DigitalStyle() As Integer
         Get
@@ -590,7 +573,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [89]
     Public Property DigitalFont() As Font
         Get
             ' Stored by reference with no equality check, like XLabelFont.
@@ -606,7 +588,6 @@ Partial Public Class Trend
     End Property
 
     '==============================Scrolling==========================================
-    ' [25]
     <DefaultValue(0)> _
     Public Property DisplayMode() As Integer
         Get
@@ -625,7 +606,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [26]
     Public Property SweepLineColor() As System.Drawing.Color
         Get
             Return m_SweepLineColor
@@ -639,7 +619,6 @@ Partial Public Class Trend
         End Set
     End Property
 
-    ' [27]
     <DefaultValue(1)> _
     Public Property SweepLineWidth() As Integer
         Get
@@ -696,7 +675,6 @@ Partial Public Class Trend
         End Set
     End Property
     '==============================DataCursor============================
-    ' [32]
     <DefaultValue(False), Browsable(False)> _
     Public Property Pause() As Boolean
         Get
@@ -785,7 +763,6 @@ L0:
         End Set
     End Property
 
-    ' [33]
     <DefaultValue(0)> _
     Public Property DataCursorMode() As Integer
         Get
@@ -797,7 +774,7 @@ L0:
             m_DataCursorMode = Value
             ' The buffer bitmap is created when there is none, at the control's size at that
             ' moment; a resize with the cursor off drops it.
-            If m_DataCursorMode > 0 AndAlso mi_BeforeDataCursorImage Is Nothing Then
+            If m_DataCursorMode > TREND_CURSOR.TREND_NONE AndAlso mi_BeforeDataCursorImage Is Nothing Then
                 mi_BeforeDataCursorImage = New System.Drawing.Bitmap(Me.Width, Me.Height)
             End If
             If m_AutoRedraw = True Then
@@ -806,7 +783,6 @@ L0:
         End Set
     End Property
 
-    ' [34]
     Public Property DataCursorColor() As System.Drawing.Color
         Get
             Return m_DataCursorColor
@@ -820,7 +796,6 @@ L0:
         End Set
     End Property
 
-    ' [35]
     <DefaultValue(1)> _
     Public Property DataCursorWidth() As Integer
         Get
@@ -837,7 +812,6 @@ L0:
         End Set
     End Property
 
-    ' [36]
     <DefaultValue(0)> _
     Public Property DataCursorStyle() As Integer
         Get
@@ -854,7 +828,6 @@ L0:
         End Set
     End Property
 
-    '[37]
     <DefaultValue(0), Browsable(False)> _
     Public ReadOnly Property DataCursorTrackID() As Integer
         Get
@@ -865,7 +838,6 @@ L0:
 
     End Property
 
-    ' [40]
     <DefaultValue(-1), Browsable(False)> _
     Public ReadOnly Property ClickTrackID() As Integer
         Get
@@ -874,7 +846,6 @@ L0:
         End Get
     End Property
 
-    ' [B1]
     <DefaultValue("Please Set the DataCursorWindowText Property")> _
     Public Property DataCursorWindowtext() As String
         Get
@@ -906,7 +877,6 @@ L0:
         End Set
     End Property
 
-    ' [B2]
     Public Property DataCursorWindowTextColor() As System.Drawing.Color
         Get
             Return m_DataCursorWindowTextColor
@@ -920,7 +890,6 @@ L0:
         End Set
     End Property
 
-    ' [B3]
     Public Property DataCursorWindowBackFillStartColor() As System.Drawing.Color
         Get
             Return m_DataCursorWindowBackFillStartColor
@@ -934,7 +903,6 @@ L0:
         End Set
     End Property
 
-    ' [B4]
     Public Property DataCursorWindowBackFillEndColor() As System.Drawing.Color
         Get
             Return m_DataCursorWindowBackFillEndColor
@@ -948,7 +916,6 @@ L0:
         End Set
     End Property
 
-    ' [B5]
     <DefaultValue(0)> _
     Public Property DataCursorWindowBackGradientMode() As Integer
         Get
@@ -965,7 +932,6 @@ L0:
         End Set
     End Property
 
-    ' [B6]
     Public Property DataCursorWindowBorderColor() As System.Drawing.Color
         Get
             Return m_DataCursorWindowBorderColor
@@ -979,7 +945,6 @@ L0:
         End Set
     End Property
 
-    ' [B7]
     <DefaultValue(1)> _
     Public Property DataCursorWindowBorderWidth() As Integer
         Get
@@ -996,7 +961,6 @@ L0:
         End Set
     End Property
 
-    ' [B8]
     <DefaultValue(2)> _
     Public Property DataCursorWindowShadowWidth() As Integer
         Get
@@ -1028,7 +992,6 @@ L0:
     End Property
 
 
-    ' [C2]
     <DefaultValue(0.0)> _
     Public Property DataCursorX() As Double
         Get

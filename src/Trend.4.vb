@@ -122,7 +122,7 @@ Partial Public Class Trend
         mi_StaticImage = New Bitmap(Me.Width, Me.Height)
         ' This buffer is created only when a data cursor mode is set. MakeDataCursorImage
         ' exits without it.
-        If m_DataCursorMode > 0 AndAlso mi_BeforeDataCursorImage Is Nothing Then mi_BeforeDataCursorImage = New Bitmap(Me.Width, Me.Height)
+        If m_DataCursorMode > TREND_CURSOR.TREND_NONE AndAlso mi_BeforeDataCursorImage Is Nothing Then mi_BeforeDataCursorImage = New Bitmap(Me.Width, Me.Height)
     End Sub
 
     Private Sub SelvenoCtrl_Terminate()
@@ -230,7 +230,7 @@ Partial Public Class Trend
         If m_Effect > 0 Then DrawBackGlassEffect(cg)
         cg.Dispose() : cg = Nothing
 
-        If m_DataCursorMode > 0 Then MakeDataCursorImage()
+        If m_DataCursorMode > TREND_CURSOR.TREND_NONE Then MakeDataCursorImage()
 
         ' This paints straight to the screen from the finished buffer, outside the Paint
         ' event.
@@ -277,7 +277,7 @@ Partial Public Class Trend
         ' This is a snapshot of the finished frame without the cursor. MakeDataCursorImage
         ' copies it back into m_Image and draws only the cursor line on it, so moving the
         ' cursor needs no full redraw.
-        If m_DataCursorMode > 0 Then
+        If m_DataCursorMode > TREND_CURSOR.TREND_NONE Then
             Dim gg As Graphics
             gg = Graphics.FromImage(mi_BeforeDataCursorImage)
             gg.DrawImage(m_Image, 0, 0)
@@ -411,22 +411,22 @@ Partial Public Class Trend
     End Sub
 
     Private Sub PrintYLabel(ByVal g As Graphics)
-        Dim i As Integer, fw As Single
+        Dim i As Integer
         Dim mi_TrackRect As Rectangle, mi_ScalRect As Rectangle, mi_LabelRect As Rectangle
-        Dim mi_Value As Double, mi_Label As String, mi_StrLen As Integer, mi_LastLen As Integer, mi_Vlen As Integer
+        Dim mi_Value As Double, mi_Label As String, mi_StrLen As Integer, mi_FirstLen As Integer, mi_Vlen As Integer
         Dim nTop As Integer, nBottom As Integer
-        Dim bScal As ScaleItem, myBrush As SolidBrush, oTrack As TrackItem
+        Dim oScale As ScaleItem, myBrush As SolidBrush, oTrack As TrackItem
 
         For Each oTrack In m_Tracks
             With oTrack
                 mi_TrackRect = .Rect
                 If .Scales.Count > 0 Then
-                    For Each bScal In .Scales
-                        With bScal
+                    For Each oScale In .Scales
+                        With oScale
                             If .Visible And .LabelVisible Then
                                 ' This runs once for each scale, before the loop below reads
                                 ' mi_YDisplayMax and mi_YDisplayMin.
-                                Call Y_Convert(bScal, True)
+                                Call Y_Convert(oScale, True)
                                 ' StartPos and StopPos are fractions of the track. Vertical
                                 ' tracks measure from the top, horizontal ones from the right
                                 ' edge. Example: top 50, height 200, StartPos 0.25 and StopPos
@@ -456,7 +456,7 @@ Partial Public Class Trend
                                     ' in the format, the label is 10^value, so a value of 2
                                     ' shows 100. Otherwise "10" is drawn, with the exponent
                                     ' added by DrawLog10 below.
-                                    If .DataType = 0 Then
+                                    If .DataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                                         'Numeric
                                         mi_Label = Format(mi_Value, .LabelFormat)
                                     Else
@@ -469,8 +469,7 @@ Partial Public Class Trend
                                     End If
 
                                     mi_StrLen = g.MeasureString(mi_Label, .LabelFont).Height
-                                    fw = g.MeasureString(mi_Label, .LabelFont).Width
-                                    mi_Vlen = fw
+                                    mi_Vlen = g.MeasureString(mi_Label, .LabelFont).Width
                                     mi_LabelRect.Width = mi_Vlen
                                     mi_LabelRect.Height = mi_StrLen
 
@@ -480,7 +479,7 @@ Partial Public Class Trend
                                         ' first-label width from the tics. LB_ALIGLEFT ends
                                         ' every label at the same point. LB_ALIGCENTER centres
                                         ' each label on the first label's midpoint.
-                                        If i = 1 Then mi_LastLen = mi_Vlen
+                                        If i = 1 Then mi_FirstLen = mi_Vlen
                                         If Not .Invert Then
                                             ' Without Invert, the first label (the maximum) sits
                                             ' at the top of the scale span. Half the text height
@@ -498,19 +497,19 @@ Partial Public Class Trend
                                         ' LabelOffset.
                                         If .TicMode = Scale_Tic_Style.STIC_CROSS Then
                                             If .LabelAlignMode = LB_ALIGN.LB_ALIGRIGHT Then
-                                                mi_LabelRect.X = mi_TrackRect.Left - .TicOffset - 10 - mi_LastLen - .LabelOffset
+                                                mi_LabelRect.X = mi_TrackRect.Left - .TicOffset - 10 - mi_FirstLen - .LabelOffset
                                             ElseIf .LabelAlignMode = LB_ALIGN.LB_ALIGLEFT Then
                                                 mi_LabelRect.X = mi_TrackRect.Left - .TicOffset - 10 - .LabelOffset - mi_LabelRect.Width
                                             ElseIf .LabelAlignMode = LB_ALIGN.LB_ALIGCENTER Then
-                                                mi_LabelRect.X = mi_TrackRect.Left - .TicOffset - 10 - mi_LastLen / 2 - mi_Vlen / 2 - .LabelOffset
+                                                mi_LabelRect.X = mi_TrackRect.Left - .TicOffset - 10 - mi_FirstLen / 2 - mi_Vlen / 2 - .LabelOffset
                                             End If
                                         Else
                                             If .LabelAlignMode = LB_ALIGN.LB_ALIGRIGHT Then
                                                 mi_LabelRect.X = mi_TrackRect.Right + .TicOffset + 10 + .LabelOffset
                                             ElseIf .LabelAlignMode = LB_ALIGN.LB_ALIGLEFT Then
-                                                mi_LabelRect.X = mi_TrackRect.Right + .TicOffset + 10 + .LabelOffset + mi_LastLen - mi_LabelRect.Width
+                                                mi_LabelRect.X = mi_TrackRect.Right + .TicOffset + 10 + .LabelOffset + mi_FirstLen - mi_LabelRect.Width
                                             ElseIf .LabelAlignMode = LB_ALIGN.LB_ALIGCENTER Then
-                                                mi_LabelRect.X = mi_TrackRect.Right + .TicOffset + 10 + mi_LastLen / 2 - mi_Vlen / 2 + .LabelOffset
+                                                mi_LabelRect.X = mi_TrackRect.Right + .TicOffset + 10 + mi_FirstLen / 2 - mi_Vlen / 2 + .LabelOffset
                                             End If
                                         End If
                                     Else
@@ -541,7 +540,7 @@ Partial Public Class Trend
 
                                     myBrush = New SolidBrush(.LabelColor)
 
-                                    If .DataType = 0 Then
+                                    If .DataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                                         'Numeric
                                         g.DrawString(mi_Label, .LabelFont, myBrush, mi_LabelRect.Left, mi_LabelRect.Top)
                                     Else
@@ -558,7 +557,7 @@ Partial Public Class Trend
                                 Next i
                             End If
                         End With
-                    Next bScal
+                    Next oScale
                 End If
             End With
         Next oTrack
@@ -566,9 +565,9 @@ Partial Public Class Trend
     End Sub
 
     Private Sub PrintXLabel(ByVal g As Graphics)
-        Dim i As Integer, fw As Single
+        Dim i As Integer
         Dim mi_TrackRect As Rectangle, mi_LabelRect As Rectangle
-        Dim mi_Value As Double, mi_Label As String, mi_LastLen As Integer
+        Dim mi_Value As Double, mi_Label As String, mi_FirstLen As Integer
         Dim myBrush As SolidBrush
 
         Dim mi_StrLen As Integer, mi_Vlen As Integer
@@ -586,7 +585,7 @@ Partial Public Class Trend
                 End If
             End If
 
-            If m_XDataType = 0 Then
+            If m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                 ' Any y, m, d, h or s in the format, in either case, makes the value a date.
                 If InStr(m_XLabelFormat.ToLower, "y", CompareMethod.Binary) <> 0 Or
                    InStr(m_XLabelFormat.ToLower, "m", CompareMethod.Binary) <> 0 Or
@@ -607,8 +606,7 @@ Partial Public Class Trend
             End If
 
             mi_StrLen = g.MeasureString(mi_Label, m_XLabelFont).Height
-            fw = g.MeasureString(mi_Label, m_XLabelFont).Width
-            mi_Vlen = fw
+            mi_Vlen = g.MeasureString(mi_Label, m_XLabelFont).Width
             mi_LabelRect.Width = mi_Vlen
             mi_LabelRect.Height = mi_StrLen
             ' X labels are laid out along the last track only. This method is reached only
@@ -633,7 +631,7 @@ Partial Public Class Trend
                 End If
             Else
                 ' As in PrintYLabel, the first label's width is the alignment reference.
-                If i = 1 Then mi_LastLen = mi_Vlen
+                If i = 1 Then mi_FirstLen = mi_Vlen
 
                 If m_Direction = BS_Direction.BS_DRI_FORWARD Then
                     mi_LabelRect.Y = mi_TrackRect.Top + (mi_TrackRect.Height * (i - 1)) / (m_XMajorTicNum - 1) - mi_StrLen / 2
@@ -642,17 +640,17 @@ Partial Public Class Trend
                 End If
 
                 If m_XLabelAlign = LB_ALIGN.LB_ALIGRIGHT Then
-                    mi_LabelRect.X = mi_TrackRect.Left - m_Tracks(m_Tracks.Count - 1).XTicOffset - 10 - mi_LastLen - m_XLabelOffset
+                    mi_LabelRect.X = mi_TrackRect.Left - m_Tracks(m_Tracks.Count - 1).XTicOffset - 10 - mi_FirstLen - m_XLabelOffset
                 ElseIf m_XLabelAlign = LB_ALIGN.LB_ALIGLEFT Then
                     mi_LabelRect.X = mi_TrackRect.Left - m_Tracks(m_Tracks.Count - 1).XTicOffset - 10 - m_XLabelOffset - mi_LabelRect.Width
                 Else
-                    mi_LabelRect.X = mi_TrackRect.Left - m_Tracks(m_Tracks.Count - 1).XTicOffset - 10 - mi_LastLen / 2 - mi_Vlen / 2 - m_XLabelOffset
+                    mi_LabelRect.X = mi_TrackRect.Left - m_Tracks(m_Tracks.Count - 1).XTicOffset - 10 - mi_FirstLen / 2 - mi_Vlen / 2 - m_XLabelOffset
                 End If
             End If
 
             myBrush = New SolidBrush(m_XLabelColor)
 
-            If m_XDataType = 0 Then
+            If m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                 g.DrawString(mi_Label, m_XLabelFont, myBrush, mi_LabelRect.Left, mi_LabelRect.Top)
             Else
                 If InStr(m_XLabelFormat, "E", CompareMethod.Binary) > 0 Then
@@ -736,7 +734,7 @@ Partial Public Class Trend
     ''' </summary>
     Private Function GetBetweenYSliders(ByVal X As Integer, ByVal Y As Integer) As Integer
         Dim i As Integer, n As Integer
-        Dim bScal As ScaleItem
+        Dim oScale As ScaleItem
 
         mi_YTwoSldTrackID = -1
         mi_YTwoSldScaleID = -1
@@ -744,41 +742,41 @@ Partial Public Class Trend
         If m_Orientation = TrendOrientation.Vertical Then
             For i = 0 To m_Tracks.Count - 1
                 For n = 0 To m_Tracks(i).Scales.Count - 1
-                    bScal = m_Tracks(i).Scales(n)
-                    If Not bScal.SliderVisible Then Continue For
+                    oScale = m_Tracks(i).Scales(n)
+                    If Not oScale.SliderVisible Then Continue For
                     ' And binds tighter than Or, so this reads (between, slider 0 first) Or
                     ' (between, slider 1 first). The crosswise test then checks slider 0 only.
-                    If ((Y >= bScal.rcYDisplaySld(0).Top + bScal.rcYDisplaySld(0).Height / 2) And _
-                        (Y <= bScal.rcYDisplaySld(1).Top + bScal.rcYDisplaySld(1).Height / 2) Or _
-                        (Y <= bScal.rcYDisplaySld(0).Top + bScal.rcYDisplaySld(0).Height / 2) _
-                        And (Y >= bScal.rcYDisplaySld(1).Top + bScal.rcYDisplaySld(1).Height / 2)) And _
-                        ((X >= bScal.rcYDisplaySld(0).Left) And (X <= bScal.rcYDisplaySld(0).Right)) Then
+                    If ((Y >= oScale.rcYDisplaySld(0).Top + oScale.rcYDisplaySld(0).Height / 2) And _
+                        (Y <= oScale.rcYDisplaySld(1).Top + oScale.rcYDisplaySld(1).Height / 2) Or _
+                        (Y <= oScale.rcYDisplaySld(0).Top + oScale.rcYDisplaySld(0).Height / 2) _
+                        And (Y >= oScale.rcYDisplaySld(1).Top + oScale.rcYDisplaySld(1).Height / 2)) And _
+                        ((X >= oScale.rcYDisplaySld(0).Left) And (X <= oScale.rcYDisplaySld(0).Right)) Then
                         mi_YTwoSldTrackID = i
                         mi_YTwoSldScaleID = n
                         ' This leaves both loops, so the first match in track-then-scale order
                         ' wins.
-                        GoTo LText
+                        GoTo lblFound
                     End If
                 Next n
             Next i
         Else
             For i = 0 To m_Tracks.Count - 1
                 For n = 0 To m_Tracks(i).Scales.Count - 1
-                    bScal = m_Tracks(i).Scales(n)
-                    If Not bScal.SliderVisible Then Continue For
-                    If ((X >= bScal.rcYDisplaySld(0).Left + bScal.rcYDisplaySld(0).Width / 2) And _
-                        (X <= bScal.rcYDisplaySld(1).Left + bScal.rcYDisplaySld(1).Width / 2) Or _
-                        (X <= bScal.rcYDisplaySld(0).Left + bScal.rcYDisplaySld(0).Width / 2) _
-                        And (X >= bScal.rcYDisplaySld(1).Left + bScal.rcYDisplaySld(1).Width / 2)) And _
-                        ((Y >= bScal.rcYDisplaySld(0).Top) And (Y <= bScal.rcYDisplaySld(0).Bottom)) Then
+                    oScale = m_Tracks(i).Scales(n)
+                    If Not oScale.SliderVisible Then Continue For
+                    If ((X >= oScale.rcYDisplaySld(0).Left + oScale.rcYDisplaySld(0).Width / 2) And _
+                        (X <= oScale.rcYDisplaySld(1).Left + oScale.rcYDisplaySld(1).Width / 2) Or _
+                        (X <= oScale.rcYDisplaySld(0).Left + oScale.rcYDisplaySld(0).Width / 2) _
+                        And (X >= oScale.rcYDisplaySld(1).Left + oScale.rcYDisplaySld(1).Width / 2)) And _
+                        ((Y >= oScale.rcYDisplaySld(0).Top) And (Y <= oScale.rcYDisplaySld(0).Bottom)) Then
                         mi_YTwoSldTrackID = i
                         mi_YTwoSldScaleID = n
-                        GoTo LText
+                        GoTo lblFound
                     End If
                 Next n
             Next i
         End If
-LText:
+lblFound:
         Return mi_YTwoSldScaleID
     End Function
 

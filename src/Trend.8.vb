@@ -141,7 +141,7 @@ Partial Public Class Trend
 
         ' DataType 0 is linear. Otherwise the limits and the samples both go through MyLog10,
         ' so positions are linear in the transformed values.
-        If mi_DataType = 0 Then
+        If mi_DataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
             md_MinValue = tmpScaleItem.DisplayMin
             md_MaxValue = tmpScaleItem.DisplayMax
         Else
@@ -161,7 +161,7 @@ Partial Public Class Trend
         mb_AreaFill = tmpVarItem.AreaFill
 
         md_SetPointValue = tmpVarItem.SetPointValue
-        If mi_DataType <> 0 Then md_SetPointValue = MyLog10(md_SetPointValue)
+        If mi_DataType <> TREND_DATATYPE.TREND_DATA_LINEAR Then md_SetPointValue = MyLog10(md_SetPointValue)
 
         mi_LineWidth = tmpVarItem.LineWidth
 
@@ -230,13 +230,13 @@ Partial Public Class Trend
 
             If i > mi_MinBufIndex Then
 
-                If m_XDataType = 0 Then
+                If m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                     md_LastXData = mi_XDataBuf(mi_tmpBufIndex2, nVarID)
                 Else
                     md_LastXData = MyLog10(mi_XDataBuf(mi_tmpBufIndex2, nVarID))
                 End If
 
-                If mi_DataType = 0 Then
+                If mi_DataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                     md_LastYData = mi_YDataBuf(mi_tmpBufIndex2, nVarID)
                 Else
                     md_LastYData = MyLog10(mi_YDataBuf(mi_tmpBufIndex2, nVarID))
@@ -263,13 +263,13 @@ Partial Public Class Trend
                 mi_tmpBufIndex = mi_tmpBufIndex - m_BufferSize
             End If
 
-            If m_XDataType = 0 Then
+            If m_XDataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                 md_CurrentXData = mi_XDataBuf(mi_tmpBufIndex, nVarID)
             Else
                 md_CurrentXData = MyLog10(mi_XDataBuf(mi_tmpBufIndex, nVarID))
             End If
 
-            If mi_DataType = 0 Then
+            If mi_DataType = TREND_DATATYPE.TREND_DATA_LINEAR Then
                 md_CurrentYData = mi_YDataBuf(mi_tmpBufIndex, nVarID)
             Else
                 md_CurrentYData = MyLog10(mi_YDataBuf(mi_tmpBufIndex, nVarID))
