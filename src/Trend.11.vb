@@ -20,8 +20,7 @@ Partial Public Class Trend
         Dim nTicOffset As Integer
         Dim nStyle As Integer
         Dim nx, ny, nx1, nx2, nx3, nv1, ny1, ny2, ny3, ny4 As Integer
-        Dim astart, astop, d10, d11 As Double
-        Dim mi_max, mi_step As Double
+        Dim dMinorStep, dNextMajorValue, dLogStep, dMajorValue As Double
         Dim npos As Integer
 
         nRect = Me.m_Tracks(nTrackID).Rect
@@ -93,8 +92,8 @@ Partial Public Class Trend
                 Next i
             Else
                 ' Here the display limits are treated as base-10 exponents. Each major interval
-                ' spans d10 of them, and major ticks stay evenly spaced in pixels.
-                d10 = (Me.mi_XDisplayMax - Me.mi_XDisplayMin) / (Me.m_XMajorTicNum - 1)
+                ' spans dLogStep of them, and major ticks stay evenly spaced in pixels.
+                dLogStep = (Me.mi_XDisplayMax - Me.mi_XDisplayMin) / (Me.m_XMajorTicNum - 1)
 
                 For i = 0 To Me.m_XMajorTicNum - 1
 
@@ -118,23 +117,23 @@ Partial Public Class Trend
                     End If
 
                     ' Direction 0 counts values up from mi_XDisplayMin, and any other value counts
-                    ' down from mi_XDisplayMax. The real values between two majors, 10^d11 and
-                    ' 10^astop, are split into XMinorTicNum + 1 equal steps.
+                    ' down from mi_XDisplayMax. The real values between two majors, dMajorValue and
+                    ' dNextMajorValue, are split into XMinorTicNum + 1 equal steps.
                     If Me.m_Direction = 0 Then
-                        d11 = Me.mi_XDisplayMin + i * d10
-                        astop = d11 + d10
-                        d11 = Math.Pow(10, d11)
-                        astop = Math.Pow(10, astop)
-                        ' Example: d10 = 1 and a lower exponent of 0 cover the values 1 to 10.
-                        ' With 8 minor ticks, astart = 9 / 9 = 1, so the minors fall at 2 through
-                        ' 9.
-                        astart = (astop - d11) / (Me.m_XMinorTicNum + 1)
+                        dMajorValue = Me.mi_XDisplayMin + i * dLogStep
+                        dNextMajorValue = dMajorValue + dLogStep
+                        dMajorValue = Math.Pow(10, dMajorValue)
+                        dNextMajorValue = Math.Pow(10, dNextMajorValue)
+                        ' Example: dLogStep = 1 and a lower exponent of 0 cover the values 1 to
+                        ' 10. With 8 minor ticks, dMinorStep = 9 / 9 = 1, so the minors fall at 2
+                        ' through 9.
+                        dMinorStep = (dNextMajorValue - dMajorValue) / (Me.m_XMinorTicNum + 1)
                     Else
-                        d11 = Me.mi_XDisplayMax - i * d10
-                        astop = d11 - d10
-                        d11 = Math.Pow(10, d11)
-                        astop = Math.Pow(10, astop)
-                        astart = (d11 - astop) / (Me.m_XMinorTicNum + 1)
+                        dMajorValue = Me.mi_XDisplayMax - i * dLogStep
+                        dNextMajorValue = dMajorValue - dLogStep
+                        dMajorValue = Math.Pow(10, dMajorValue)
+                        dNextMajorValue = Math.Pow(10, dNextMajorValue)
+                        dMinorStep = (dMajorValue - dNextMajorValue) / (Me.m_XMinorTicNum + 1)
                     End If
 
                     ' The last major tick ends the axis, so no minor ticks follow it.
@@ -142,15 +141,15 @@ Partial Public Class Trend
                         For j = 1 To Me.m_XMinorTicNum
                             If Me.m_Direction = 0 Then
                                 ' The offset from the major tick is the interval width divided by
-                                ' d10, times the log distance. With a 100-pixel interval and d10 =
-                                ' 1, the value 2 lands log10(2) ≈ 0.301 of the way, which is 30
-                                ' pixels past the major tick.
-                                nx = CInt(ny + nRect.Width / (Me.m_XMajorTicNum - 1) / d10 * (MyLog10(d11 + j * astart) - MyLog10(d11)))
+                                ' dLogStep, times the log distance. With a 100-pixel interval and
+                                ' dLogStep = 1, the value 2 lands log10(2) ≈ 0.301 of the way,
+                                ' which is 30 pixels past the major tick.
+                                nx = CInt(ny + nRect.Width / (Me.m_XMajorTicNum - 1) / dLogStep * (MyLog10(dMajorValue + j * dMinorStep) - MyLog10(dMajorValue)))
                             Else
-                                ' Because j never exceeds XMinorTicNum, d11 - j * astart stays
-                                ' above astop, which is above zero. So the log argument is always
-                                ' positive.
-                                nx = CInt(ny + nRect.Width / (Me.m_XMajorTicNum - 1) / d10 * (MyLog10(d11) - MyLog10(d11 - j * astart)))
+                                ' Because j never exceeds XMinorTicNum, dMajorValue - j *
+                                ' dMinorStep stays above dNextMajorValue, which is above zero. So
+                                ' the log argument is always positive.
+                                nx = CInt(ny + nRect.Width / (Me.m_XMajorTicNum - 1) / dLogStep * (MyLog10(dMajorValue) - MyLog10(dMajorValue - j * dMinorStep)))
                             End If
                             nx1 = nx
                             nx2 = nx
@@ -223,7 +222,7 @@ Partial Public Class Trend
                     End If
                 Next i
             Else
-                d10 = (Me.mi_XDisplayMax - Me.mi_XDisplayMin) / (Me.m_XMajorTicNum - 1)
+                dLogStep = (Me.mi_XDisplayMax - Me.mi_XDisplayMin) / (Me.m_XMajorTicNum - 1)
                 For i = 0 To Me.m_XMajorTicNum - 1
                     ' npos keeps the major tick's y as the base for its minor ticks, because ny is
                     ' overwritten inside the minor loop.
@@ -246,25 +245,25 @@ Partial Public Class Trend
 
                     ' Direction 0 puts the minimum at the top, and the values grow downward.
                     If Me.m_Direction = 0 Then
-                        d11 = Me.mi_XDisplayMin + i * d10
-                        mi_max = d11 + d10
-                        d11 = Math.Pow(10, d11)
-                        mi_max = Math.Pow(10, mi_max)
-                        mi_step = (mi_max - d11) / (Me.m_XMinorTicNum + 1)
+                        dMajorValue = Me.mi_XDisplayMin + i * dLogStep
+                        dNextMajorValue = dMajorValue + dLogStep
+                        dMajorValue = Math.Pow(10, dMajorValue)
+                        dNextMajorValue = Math.Pow(10, dNextMajorValue)
+                        dMinorStep = (dNextMajorValue - dMajorValue) / (Me.m_XMinorTicNum + 1)
                     Else
-                        d11 = Me.mi_XDisplayMax - i * d10
-                        mi_max = d11 - d10
-                        d11 = Math.Pow(10, d11)
-                        mi_max = Math.Pow(10, mi_max)
-                        mi_step = (d11 - mi_max) / (Me.m_XMinorTicNum + 1)
+                        dMajorValue = Me.mi_XDisplayMax - i * dLogStep
+                        dNextMajorValue = dMajorValue - dLogStep
+                        dMajorValue = Math.Pow(10, dMajorValue)
+                        dNextMajorValue = Math.Pow(10, dNextMajorValue)
+                        dMinorStep = (dMajorValue - dNextMajorValue) / (Me.m_XMinorTicNum + 1)
                     End If
 
                     If i < Me.m_XMajorTicNum - 1 Then
                         For j = 1 To Me.m_XMinorTicNum
                             If Me.m_Direction = 0 Then
-                                ny = CInt(npos + nRect.Height / (Me.m_XMajorTicNum - 1) / d10 * (MyLog10(d11 + j * mi_step) - MyLog10(d11)))
+                                ny = CInt(npos + nRect.Height / (Me.m_XMajorTicNum - 1) / dLogStep * (MyLog10(dMajorValue + j * dMinorStep) - MyLog10(dMajorValue)))
                             Else
-                                ny = CInt(npos + nRect.Height / (Me.m_XMajorTicNum - 1) / d10 * (MyLog10(d11) - MyLog10(d11 - j * mi_step)))
+                                ny = CInt(npos + nRect.Height / (Me.m_XMajorTicNum - 1) / dLogStep * (MyLog10(dMajorValue) - MyLog10(dMajorValue - j * dMinorStep)))
                             End If
                             nv1 = ny
                             ny1 = ny
@@ -299,8 +298,8 @@ Partial Public Class Trend
         Dim nRect, sRect As Rectangle
         Dim ntic, nbigtic As Integer
         Dim nx, ny, nx1, nx2, nx3, nv1, ny1, ny2, ny3, ny4 As Integer
-        Dim d30, d31, d50, d51 As Double
-        Dim max, mi_step As Double
+        Dim dLogStep, dMajorValue As Double
+        Dim dNextMajorValue, dMinorStep As Double
 
         nRect = Me.m_Tracks(nTrackID).Rect
 
@@ -380,11 +379,11 @@ Partial Public Class Trend
                     Next i
                 Else
                     ' The shared fields mi_YDisplayMin and mi_YDisplayMax are read right after
-                    ' Y_Convert runs for this scale. Keep this call ahead of d30, or another
+                    ' Y_Convert runs for this scale. Keep this call ahead of dLogStep, or another
                     ' scale's limits may be used.
                     Me.Y_Convert(Me.m_Tracks(nTrackID).Scales.Item(k), True)
 
-                    d30 = (Me.mi_YDisplayMax - Me.mi_YDisplayMin) / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1)
+                    dLogStep = (Me.mi_YDisplayMax - Me.mi_YDisplayMin) / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1)
                     For i = 0 To Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1
                         ny = CInt(sRect.Top + (sRect.Height * i) / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1))
                         npos = ny
@@ -403,17 +402,17 @@ Partial Public Class Trend
                         ' Invert False puts the maximum at the top, because screen y grows
                         ' downward. Invert True puts the minimum at the top.
                         If Me.m_Tracks(nTrackID).Scales.Item(k).Invert = False Then
-                            d31 = Me.mi_YDisplayMax - i * d30
-                            max = d31 - d30
-                            d31 = Math.Pow(10, d31)
-                            max = Math.Pow(10, max)
-                            mi_step = (d31 - max) / (Me.m_Tracks(nTrackID).Scales.Item(k).MinorTicNum + 1)
+                            dMajorValue = Me.mi_YDisplayMax - i * dLogStep
+                            dNextMajorValue = dMajorValue - dLogStep
+                            dMajorValue = Math.Pow(10, dMajorValue)
+                            dNextMajorValue = Math.Pow(10, dNextMajorValue)
+                            dMinorStep = (dMajorValue - dNextMajorValue) / (Me.m_Tracks(nTrackID).Scales.Item(k).MinorTicNum + 1)
                         Else
-                            d31 = Me.mi_YDisplayMin + i * d30
-                            max = d31 + d30
-                            d31 = Math.Pow(10, d31)
-                            max = Math.Pow(10, max)
-                            mi_step = (max - d31) / (Me.m_Tracks(nTrackID).Scales.Item(k).MinorTicNum + 1)
+                            dMajorValue = Me.mi_YDisplayMin + i * dLogStep
+                            dNextMajorValue = dMajorValue + dLogStep
+                            dMajorValue = Math.Pow(10, dMajorValue)
+                            dNextMajorValue = Math.Pow(10, dNextMajorValue)
+                            dMinorStep = (dNextMajorValue - dMajorValue) / (Me.m_Tracks(nTrackID).Scales.Item(k).MinorTicNum + 1)
                         End If
 
                         ' The last major tick ends the scale, so no minor ticks follow it.
@@ -421,11 +420,12 @@ Partial Public Class Trend
                             For j = 1 To Me.m_Tracks(nTrackID).Scales.Item(k).MinorTicNum
                                 If Me.m_Tracks(nTrackID).Scales.Item(k).Invert = False Then
                                     ' The distance from the major tick grows as the value falls
-                                    ' below d31. Since j is at most MinorTicNum, d31 - j * mi_step
-                                    ' stays above max, which is above zero.
-                                    ny = CInt(npos + sRect.Height / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1) / d30 * (MyLog10(d31) - MyLog10(d31 - j * mi_step)))
+                                    ' below dMajorValue. Since j is at most MinorTicNum,
+                                    ' dMajorValue - j * dMinorStep stays above dNextMajorValue,
+                                    ' which is above zero.
+                                    ny = CInt(npos + sRect.Height / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1) / dLogStep * (MyLog10(dMajorValue) - MyLog10(dMajorValue - j * dMinorStep)))
                                 Else
-                                    ny = CInt(npos + sRect.Height / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1) / d30 * (MyLog10(d31 + j * mi_step) - MyLog10(d31)))
+                                    ny = CInt(npos + sRect.Height / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1) / dLogStep * (MyLog10(dMajorValue + j * dMinorStep) - MyLog10(dMajorValue)))
                                 End If
                                 nv1 = ny
                                 ny3 = ny
@@ -481,11 +481,11 @@ Partial Public Class Trend
                         End If
                     Next i
                 Else
-                    ' As in the other orientation, d50 depends on the limits that are current
+                    ' As in the other orientation, dLogStep depends on the limits that are current
                     ' after Y_Convert for this scale.
                     Me.Y_Convert(Me.m_Tracks(nTrackID).Scales.Item(k), True)
 
-                    d50 = (Me.mi_YDisplayMax - Me.mi_YDisplayMin) / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1)
+                    dLogStep = (Me.mi_YDisplayMax - Me.mi_YDisplayMin) / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1)
                     For i = 0 To Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1
                         nx = CInt(sRect.Left + (sRect.Width * i) / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1))
                         npos = nx
@@ -502,25 +502,25 @@ Partial Public Class Trend
 
                         ' In this orientation Invert False puts the minimum at the left.
                         If Me.m_Tracks(nTrackID).Scales.Item(k).Invert = False Then
-                            d51 = Me.mi_YDisplayMin + i * d50
-                            max = d51 + d50
-                            d51 = Math.Pow(10, d51)
-                            max = Math.Pow(10, max)
-                            mi_step = (max - d51) / (Me.m_Tracks(nTrackID).Scales.Item(k).MinorTicNum + 1)
+                            dMajorValue = Me.mi_YDisplayMin + i * dLogStep
+                            dNextMajorValue = dMajorValue + dLogStep
+                            dMajorValue = Math.Pow(10, dMajorValue)
+                            dNextMajorValue = Math.Pow(10, dNextMajorValue)
+                            dMinorStep = (dNextMajorValue - dMajorValue) / (Me.m_Tracks(nTrackID).Scales.Item(k).MinorTicNum + 1)
                         Else
-                            d51 = Me.mi_YDisplayMax - i * d50
-                            max = d51 - d50
-                            d51 = Math.Pow(10, d51)
-                            max = Math.Pow(10, max)
-                            mi_step = (d51 - max) / (Me.m_Tracks(nTrackID).Scales.Item(k).MinorTicNum + 1)
+                            dMajorValue = Me.mi_YDisplayMax - i * dLogStep
+                            dNextMajorValue = dMajorValue - dLogStep
+                            dMajorValue = Math.Pow(10, dMajorValue)
+                            dNextMajorValue = Math.Pow(10, dNextMajorValue)
+                            dMinorStep = (dMajorValue - dNextMajorValue) / (Me.m_Tracks(nTrackID).Scales.Item(k).MinorTicNum + 1)
                         End If
 
                         If i < Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1 Then
                             For j = 1 To Me.m_Tracks(nTrackID).Scales.Item(k).MinorTicNum
                                 If Me.m_Tracks(nTrackID).Scales.Item(k).Invert = False Then
-                                    nx = CInt(npos + sRect.Width / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1) / d50 * (MyLog10(d51 + j * mi_step) - MyLog10(d51)))
+                                    nx = CInt(npos + sRect.Width / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1) / dLogStep * (MyLog10(dMajorValue + j * dMinorStep) - MyLog10(dMajorValue)))
                                 Else
-                                    nx = CInt(npos + sRect.Width / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1) / d50 * (MyLog10(d51) - MyLog10(d51 - j * mi_step)))
+                                    nx = CInt(npos + sRect.Width / (Me.m_Tracks(nTrackID).Scales.Item(k).MajorTicNum - 1) / dLogStep * (MyLog10(dMajorValue) - MyLog10(dMajorValue - j * dMinorStep)))
                                 End If
                                 nx1 = nx
                                 nx2 = nx
