@@ -570,8 +570,8 @@ Partial Public Class Trend
         Dim nStartPosH, nStopPosH, nYPos As Integer
         Dim nStartTicEnd, nStopTicEnd As Integer
         Dim dMinorTicSpacing As Double  '次刻度间隔
-        Dim dMinorTicNum As Double
-        Dim dMinorTicValue As Double    '小刻度值
+        Dim dMajorTicSpacing As Double
+        Dim dMajorTicValue As Double
         Dim dCurValue As Double
         Dim dValue As Double
         Dim rcTrack As Rectangle
@@ -585,8 +585,8 @@ Partial Public Class Trend
             '当坐标最大值刚好是主刻度大小的整数倍,dCurValue==mi_XDisplayMax,所以要修正此时的dCurValue值 
             dCurValue = mi_XDisplayMax
         End If
-        ' dMinorTicNum holds the major spacing. In the example above it is 2 * 5 = 10.
-        dMinorTicNum = dMinorTicSpacing * (m_XMinorTicNum + 1)
+        ' In the example above the major spacing is 2 * 5 = 10.
+        dMajorTicSpacing = dMinorTicSpacing * (m_XMinorTicNum + 1)
 
         For i As Integer = 0 To m_Tracks.Count - 1
             rcTrack = m_Tracks(i).Rect
@@ -623,8 +623,8 @@ Partial Public Class Trend
                     ' A tick counts as major when its value is a multiple of the major spacing
                     ' within MyEqual. Majors are therefore fixed to values, not counted from
                     ' mi_XDisplayMin, and only majors get the long tick and a label.
-                    dMinorTicValue = Fix(dValue / dMinorTicNum) * dMinorTicNum
-                    If MyEqual(System.Math.Abs(dValue - dMinorTicValue), dMinorTicNum) Or MyEqual(dValue - dMinorTicValue, 0) Then
+                    dMajorTicValue = Fix(dValue / dMajorTicSpacing) * dMajorTicSpacing
+                    If MyEqual(System.Math.Abs(dValue - dMajorTicValue), dMajorTicSpacing) Or MyEqual(dValue - dMajorTicValue, 0) Then
                         nStartPosH = rcTrack.Bottom + m_Tracks(i).XTicOffset + m_MajorTicLen
                         nStopPosH = rcTrack.Top - m_Tracks(i).XTicOffset - m_MajorTicLen
                         If m_XLabelVisible Then
@@ -673,8 +673,8 @@ Partial Public Class Trend
                     nPos = nYPos
                     nStartPosV = nYPos
                     nStopPosV = nYPos
-                    dMinorTicValue = Fix(dValue / dMinorTicNum) * dMinorTicNum
-                    If MyEqual(System.Math.Abs(dValue - dMinorTicValue), dMinorTicNum) Or MyEqual(dValue - dMinorTicValue, 0) Then
+                    dMajorTicValue = Fix(dValue / dMajorTicSpacing) * dMajorTicSpacing
+                    If MyEqual(System.Math.Abs(dValue - dMajorTicValue), dMajorTicSpacing) Or MyEqual(dValue - dMajorTicValue, 0) Then
                         ' nTicCount is not reset between tracks. Only the first major tick of
                         ' the first track passes 1, and that call sets the width that all
                         ' later labels line up on.
@@ -775,9 +775,7 @@ Partial Public Class Trend
                 n_SolidBrush = Nothing
             End If
         Else
-            Dim n_SpBarr As String
-            n_SpBarr = Format(Value, m_XLabelFormat)
-            DrawLog10(g, "10", n_SpBarr, m_XLabelFont, m_XLabelColor, rcLabel)
+            DrawLog10(g, "10", Format(Value, m_XLabelFormat), m_XLabelFont, m_XLabelColor, rcLabel)
         End If
     End Sub
 

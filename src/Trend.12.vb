@@ -31,7 +31,6 @@ Partial Public Class Trend
 #End Region
 
 #Region " Local Function Definition "
-    'BiTBLT Constant Definition
 
     Private Sub Draw3DText(ByVal g As Graphics, ByVal nText As String, ByVal nFont As Font, ByVal rc As Rectangle, ByVal nColor As Color, ByVal nAlignMode As Integer, ByVal nStyle As Integer, ByVal nShadowWidth As Integer, ByVal nShadowColor As Color)
         Dim sf As New StringFormat, rcShadow As Rectangle, rcSmboss As Rectangle, rc2 As Rectangle = rc, br As SolidBrush
@@ -306,7 +305,7 @@ L0:
 
         ' The clicked track is saved before hit testing, so keyboard cursor moves use the last
         ' track pressed even when the press landed on a slider.
-        m_ClickTrackID = IsPointInTracks(e.X, e.Y)
+        m_ClickTrackID = GetTrackAtPoint(e.X, e.Y)
         ' Hit tests run in priority order. Sliders win over track separators, and separators
         ' win over the track interior, so a press on a boundary starts a resize rather than a
         ' cursor move.
@@ -323,7 +322,7 @@ L0:
         ElseIf m_ClickTrackID > -1 Then
             If e.Button = Windows.Forms.MouseButtons.Left Then
                 If m_DataCursorMode > TREND_CURSOR.TREND_NONE Then
-                    mi_MouseClick = 5
+                    mi_MouseClick = MouseState.TDATACURSOR
                     ShowMouseCursorLine(e)
                 End If
             Else
@@ -375,7 +374,7 @@ L0:
                     ResizeTrack(e)
                     RaiseEvent cstTrackResized()
                 End If
-                If mi_MouseClick = 5 Then
+                If mi_MouseClick = MouseState.TDATACURSOR Then
                     ShowMouseCursorLine(e)
                 End If
                 If mi_MouseClick = 6 Then

@@ -300,7 +300,6 @@ errexit:
     ''' </summary>
     Public Function cstGetCandleAvgValue(ByVal nVarID As Integer, ByVal nBufIndex As Integer, ByVal nNum As Integer) As Double
         Dim nSum As Double
-        Dim nAvg As Double
         Dim i As Integer
         Dim nDataNum As Integer
         Dim nRealBufIndex As Integer
@@ -345,8 +344,7 @@ errexit:
         Next
         ' When nNum is zero or less, nDataNum stays 0 and Double division gives NaN instead of
         ' raising an error.
-        nAvg = nSum / nDataNum
-        cstGetCandleAvgValue = nAvg
+        cstGetCandleAvgValue = nSum / nDataNum
         Exit Function
 
 errexit:
@@ -636,7 +634,7 @@ errexit:
     Public Sub cstClearAfter(ByVal X As Double)
         Dim i As Integer
         Dim j As Integer
-        Dim nData() As Integer, nStart() As Integer, k As Integer
+        Dim nDataNum() As Integer, nStart() As Integer, k As Integer
         Dim nXBuf(,) As Double
         Dim nYBuf(,) As Double
 
@@ -649,12 +647,12 @@ errexit:
         nXBuf = mi_XDataBuf
         nYBuf = mi_YDataBuf
 
-        ReDim nData(m_Vars.Count - 1)
+        ReDim nDataNum(m_Vars.Count - 1)
         ReDim nStart(m_Vars.Count - 1)
 
         ' The count of points held and, once the ring buffer has wrapped, the slot of the oldest.
         For i = 0 To m_Vars.Count - 1
-            nData(i) = m_Vars.Item(i).CurrentBufIndex
+            nDataNum(i) = m_Vars.Item(i).CurrentBufIndex
             If m_Vars.Item(i).m_IsBufferFull Then nStart(i) = m_Vars.Item(i).m_BufIndex Mod m_BufferSize
         Next
 
@@ -666,7 +664,7 @@ errexit:
             ' Each variable is rebuilt by re-adding the kept points from the oldest on, so
             ' indexes and statistics are derived again. Points exactly at X are kept. Only X/Y
             ' pairs are re-added, not candle values.
-            For j = 0 To nData(i) - 1
+            For j = 0 To nDataNum(i) - 1
                 k = (nStart(i) + j) Mod m_BufferSize
                 If nXBuf(k, i) <= X Then
                     SaveDataToBuf(i, nXBuf(k, i), nYBuf(k, i))
@@ -689,7 +687,7 @@ errexit:
     Public Sub cstClearBefore(ByVal X As Double)
         Dim i As Integer
         Dim j As Integer
-        Dim nData() As Integer, nStart() As Integer, k As Integer
+        Dim nDataNum() As Integer, nStart() As Integer, k As Integer
         Dim nXBuf(,) As Double
         Dim nYBuf(,) As Double
 
@@ -702,18 +700,18 @@ errexit:
         nXBuf = mi_XDataBuf
         nYBuf = mi_YDataBuf
 
-        ReDim nData(m_Vars.Count - 1)
+        ReDim nDataNum(m_Vars.Count - 1)
         ReDim nStart(m_Vars.Count - 1)
 
         ' The count of points held and, once the ring buffer has wrapped, the slot of the oldest.
         For i = 0 To m_Vars.Count - 1
-            nData(i) = m_Vars.Item(i).CurrentBufIndex
+            nDataNum(i) = m_Vars.Item(i).CurrentBufIndex
             If m_Vars.Item(i).m_IsBufferFull Then nStart(i) = m_Vars.Item(i).m_BufIndex Mod m_BufferSize
         Next
 
         ClearAllBuf()
         For i = 0 To m_Vars.Count - 1
-            For j = 0 To nData(i) - 1
+            For j = 0 To nDataNum(i) - 1
                 k = (nStart(i) + j) Mod m_BufferSize
                 ' Points exactly at X are kept.
                 If nXBuf(k, i) >= X Then
@@ -1086,9 +1084,8 @@ errexit:
     <System.ComponentModel.Browsable(False)> _
     Public Shadows Property ForeColor() As System.Drawing.Color
         Get
-            Dim tmpColor As System.Drawing.Color
             ' Always returns Color.Empty, and assignments are discarded.
-            Return tmpColor
+            Return Color.Empty
         End Get
         Set(ByVal Value As System.Drawing.Color)
         End Set

@@ -198,7 +198,6 @@ Partial Public Class Trend
        ''' </summary>
        Private Sub DrawYDisplaySld(ByVal g As Graphics, ByVal nTrackID As Integer)
            Dim rcYDisplaySld(1) As Rectangle
-           Dim nLength As Integer
            Dim I As Integer
 
            ' A track with no scales draws no sliders.
@@ -355,7 +354,7 @@ Partial Public Class Trend
            ' track, scale, then index order wins.
            Dim bFind As Integer = 0
            Dim i, j, idx As Integer
-           Dim rect, nRect As Rectangle
+           Dim nRect As Rectangle
 
            For i = 0 To m_Tracks.Count - 1
                For j = 0 To m_Tracks(i).Scales.Count - 1
@@ -393,7 +392,6 @@ lblFind:
            Dim nTrackID As Integer
            Dim nScaleID As Integer
            Dim nIndex As Integer
-           Dim nRange As Rectangle
            Dim nYPos As Integer
            Dim rcClient As Rectangle
            Dim rectStart, rectStop As Integer
@@ -584,7 +582,7 @@ lblFind:
 
 #Region "Find moveing tracks"
        'find a track contains the point(X,Y)
-       Private Function IsPointInTracks(ByVal X As Integer, ByVal Y As Integer) As Integer
+       Private Function GetTrackAtPoint(ByVal X As Integer, ByVal Y As Integer) As Integer
            Dim i As Integer
            Dim rect As Rectangle
            Dim nTrack As Integer = -1
@@ -635,7 +633,7 @@ lblFind:
 
            'refresh track id, mouse maybe move to another track
            ' when press mouse, m_DataCursorTrackID will not be refreshed
-           nTrack = IsPointInTracks(X, Y)
+           nTrack = GetTrackAtPoint(X, Y)
 
            If nTrack > -1 Then
                m_DataCursorTrackID = nTrack
@@ -678,8 +676,8 @@ lblFind:
            ' it is placed from the cursor time, and nothing is drawn when that time lies outside
            ' the shown window.
            If (m_DataCursorMode = TREND_CURSOR.TREND_MULTILINE And nMouseMode = 1) Then
-               nXPos = CInt(mi_DataCursorPosX)
-               nYPos = CInt(mi_DataCursorPosY)
+               nXPos = mi_DataCursorPosX
+               nYPos = mi_DataCursorPosY
            Else
                If (mi_DataCursorX < mi_XDisplayMin Or mi_DataCursorX > mi_XDisplayMax) Then
                    path.Dispose()
@@ -861,8 +859,8 @@ lblFind:
                Dim rectTemp As Rectangle
                If m_DataCursorWindowShadowWidth > 0 Then
                    rectTemp = rectText
-                   rectTemp.X = CInt(rectText.X + m_DataCursorWindowShadowWidth)
-                   rectTemp.Y = CInt(rectText.Y + m_DataCursorWindowShadowWidth)
+                   rectTemp.X = rectText.X + m_DataCursorWindowShadowWidth
+                   rectTemp.Y = rectText.Y + m_DataCursorWindowShadowWidth
                    path.AddRectangle(rectTemp)
                    DrawGradientPath(g, path, rectTemp, System.Drawing.Color.FromArgb(96, System.Drawing.Color.Black), System.Drawing.Color.FromArgb(96, System.Drawing.Color.Black), 0)
                    If m_DataCursorWindowBorderWidth > 0 Then
@@ -941,11 +939,7 @@ lblFind:
                nValue = 10 ^ nValue
            End If
 
-           Dim strText As String
-           'regular to ccheck the string(main the the format string )
-           strText = Format(nValue, itemY.LabelFormat)
-
-           Return strText
+           Return Format(nValue, itemY.LabelFormat)
        End Function
 
 

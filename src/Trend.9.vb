@@ -203,7 +203,7 @@ ErrHand:
         ElseIf GetBetweenYSliders(X, Y) > -1 Then
             '// Get Slider object between X and Y position
             Index = 7
-        ElseIf IsPointInTracks(X, Y) > -1 Then  ''Check cursor position in the Tracks area
+        ElseIf GetTrackAtPoint(X, Y) > -1 Then  ''Check cursor position in the Tracks area
             If m_EnablePanning Then Index = 8
         Else
             Index = -1
@@ -272,8 +272,8 @@ ErrHand:
                     nRect1.Y = nRect.Top + i * (StopPos + nSep)
                     nRect1.Height = StopPos
                     m_Tracks(i).Rect = nRect1
-                    CType(m_Tracks(i), TrackItem).StartPos = (nRect1.Top - nRect.Top) / nRect.Height
-                    CType(m_Tracks(i), TrackItem).StopPos = (nRect1.Bottom - nRect.Top) / nRect.Height
+                    m_Tracks(i).StartPos = (nRect1.Top - nRect.Top) / nRect.Height
+                    m_Tracks(i).StopPos = (nRect1.Bottom - nRect.Top) / nRect.Height
                 Next 'i
             End If
 
@@ -311,8 +311,8 @@ ErrHand:
                     rc.Height = StartPos
                     rc.Y = nRect.Bottom - (m_Tracks.Count - 1 - i) * (StartPos + nSep) - rc.Height
                     m_Tracks(i).Rect = rc
-                    CType(m_Tracks(i), TrackItem).StartPos = (rc.Top - nRect.Top) / nRect.Height
-                    CType(m_Tracks(i), TrackItem).StopPos = (rc.Bottom - nRect.Top) / nRect.Height
+                    m_Tracks(i).StartPos = (rc.Top - nRect.Top) / nRect.Height
+                    m_Tracks(i).StopPos = (rc.Bottom - nRect.Top) / nRect.Height
 
                 Next 'i
             End If
@@ -354,8 +354,8 @@ ErrHand:
                     nRect1.Width = StopPos
                     nRect1.X = nRect.Right - i * (StopPos + nSep) - StopPos
                     m_Tracks(i).Rect = nRect1
-                    CType(m_Tracks(i), TrackItem).StartPos = (nRect.Right - nRect1.Right) / nRect.Width
-                    CType(m_Tracks(i), TrackItem).StopPos = (nRect.Right - nRect1.Left) / nRect.Width
+                    m_Tracks(i).StartPos = (nRect.Right - nRect1.Right) / nRect.Width
+                    m_Tracks(i).StopPos = (nRect.Right - nRect1.Left) / nRect.Width
                 Next 'i
             End If
 
@@ -391,8 +391,8 @@ ErrHand:
                     nRect1.Width = StartPos
                     nRect1.X = nRect.Left + (m_Tracks.Count - 1 - i) * (StartPos + nSep)
                     m_Tracks(i).Rect = nRect1
-                    CType(m_Tracks(i), TrackItem).StartPos = (nRect.Right - nRect1.Right) / nRect.Width
-                    CType(m_Tracks(i), TrackItem).StopPos = (nRect.Right - nRect1.Left) / nRect.Width
+                    m_Tracks(i).StartPos = (nRect.Right - nRect1.Right) / nRect.Width
+                    m_Tracks(i).StopPos = (nRect.Right - nRect1.Left) / nRect.Width
                 Next 'i
             End If
         End If
@@ -410,16 +410,16 @@ ErrHand:
         End If
 
         For i = nStartIndex To nEndIndex
-            rc = CType(m_Tracks(i), TrackItem).Rect
+            rc = m_Tracks(i).Rect
             ' A border value of 1 insets the client area by 2 px on every side.
             If m_TrackBorder = 1 Then
                 nRect1.X = rc.Left + 2
                 nRect1.Width = rc.Width - 4
                 nRect1.Y = rc.Top + 2
                 nRect1.Height = rc.Height - 4
-                CType(m_Tracks(i), TrackItem).ClientRect = nRect1
+                m_Tracks(i).ClientRect = nRect1
             Else
-                CType(m_Tracks(i), TrackItem).ClientRect = rc
+                m_Tracks(i).ClientRect = rc
             End If
         Next 'i
         DrawGraph()
@@ -435,8 +435,8 @@ ErrHand:
         SizePercent = (1 - m_TrackSeparation * (m_Tracks.Count - 1)) / m_Tracks.Count
 
         For i = 0 To m_Tracks.Count - 1
-            CType(m_Tracks(i), TrackItem).StartPos = (i * (SizePercent + m_TrackSeparation))
-            CType(m_Tracks(i), TrackItem).StopPos = CType(m_Tracks(i), TrackItem).StartPos + SizePercent
+            m_Tracks(i).StartPos = (i * (SizePercent + m_TrackSeparation))
+            m_Tracks(i).StopPos = m_Tracks(i).StartPos + SizePercent
         Next 'i
 
     End Sub
