@@ -3,28 +3,6 @@ Partial Public Class Trend
 
 #Region " Class variables "
 
-    ' Property members variables
-
-    ' Collections of x, y data buffer.
-
-    ' Candlestick buffer
-
-    ' Used to store the buffer index for displaying and statistic.
-
-    ' Two Scroll sliders delta from the original pos for the mouse event.
-
-    ' Record the current line and span value
-
-    ' Record the previous current line position in pixel coordinate system.
-
-    ' Record the x minimum value of the variables collection
-    ' when the sweep line begin to sweep the data points from left to right side.
-
-    ' Record the x maximum value and minimum value of 
-    ' left and right scroll slider.
-
-    ' The x value of the cursor date in the arbitrary time span.
-
     ' Working values kept between calls.
     Private mi_BufFullVarID As Integer
     Private mi_XMinBufIndex As Integer

@@ -115,12 +115,12 @@ ErrHand:
         Dim i As Integer
         Dim nRect1 As Rectangle
         Dim nRect2 As Rectangle
-        Dim tmpI As Integer = 0
+        Dim nSepTrackID As Integer = 0
         ' A single track or disabled sizing never reports a separator.
         If m_Tracks.Count = 1 Or m_EnableTrackSizing = False Then
-            tmpI = 0
-            Index = tmpI
-            Return tmpI
+            nSepTrackID = 0
+            Index = nSepTrackID
+            Return nSepTrackID
         End If
         If m_Orientation = ScrollBarOrientation.Horizontal Then
             For i = 1 To m_Tracks.Count - 1
@@ -128,7 +128,7 @@ ErrHand:
                 nRect2 = m_Tracks(i).Rect
                 ' Horizontal tracks stack top to bottom, and both gap edges count as a hit.
                 If Y >= nRect1.Bottom And Y <= nRect2.Top Then
-                    tmpI = i
+                    nSepTrackID = i
                     Exit For
                 End If
             Next 'i
@@ -138,13 +138,13 @@ ErrHand:
                 nRect2 = m_Tracks(i).Rect
                 ' Vertical tracks run right to left, so track i-1 lies to the right of track i.
                 If X <= nRect1.Left And X >= nRect2.Right Then
-                    tmpI = i
+                    nSepTrackID = i
                     Exit For
                 End If
             Next 'i
         End If
-        Index = tmpI
-        Return tmpI
+        Index = nSepTrackID
+        Return nSepTrackID
     End Function
 
     ''// Set mousepointer cursor
@@ -554,15 +554,15 @@ ErrHand:
     End Sub
 
 
-    Private Sub DrawLog10(ByVal g As Graphics, ByVal a As String, ByVal b As String, ByVal fntFont As System.Drawing.Font, ByVal nColor As Color, ByVal rc As Rectangle)
+    Private Sub DrawLog10(ByVal g As Graphics, ByVal sBase As String, ByVal sExponent As String, ByVal fntFont As System.Drawing.Font, ByVal nColor As Color, ByVal rc As Rectangle)
 
         ' The exponent is drawn 2 points smaller, 6 px left of rc's right edge, and raised by the
         ' small font height minus 4.
         Dim fntLabel_sml As Font = New Font(fntFont.Name, fntFont.Size - 2, fntFont.Style)
 
         Using br As New SolidBrush(nColor)
-            g.DrawString(a, fntFont, br, rc.Left, rc.Top)
-            g.DrawString(b, fntLabel_sml, br, rc.Right - 6, rc.Top - fntLabel_sml.Height + 4)
+            g.DrawString(sBase, fntFont, br, rc.Left, rc.Top)
+            g.DrawString(sExponent, fntLabel_sml, br, rc.Right - 6, rc.Top - fntLabel_sml.Height + 4)
         End Using
 
         If (Not fntLabel_sml Is Nothing) Then
