@@ -438,13 +438,13 @@ Partial Public Class Trend
         xDataRange = mi_XDisplayMax - mi_XDisplayMin
         Dim nPos As Integer
         If m_Orientation = TrendOrientation.Vertical Then
-            If m_Direction = 0 Then
+            If m_Direction = BS_Direction.BS_DRI_FORWARD Then
                 nPos = rctTrack.Right - rctTrack.Width * (mi_XDisplayMax - Value) / xDataRange
             Else
                 nPos = rctTrack.Left + rctTrack.Width * (mi_XDisplayMax - Value) / xDataRange
             End If
         Else
-            If m_Direction = 0 Then
+            If m_Direction = BS_Direction.BS_DRI_FORWARD Then
                 nPos = rctTrack.Bottom - rctTrack.Height * (mi_XDisplayMax - Value) / xDataRange
             Else
                 nPos = rctTrack.Top + rctTrack.Height * (mi_XDisplayMax - Value) / xDataRange

@@ -119,7 +119,7 @@ Partial Public Class Trend
                     ' Direction 0 counts values up from mi_XDisplayMin, and any other value counts
                     ' down from mi_XDisplayMax. The real values between two majors, dMajorValue and
                     ' dNextMajorValue, are split into XMinorTicNum + 1 equal steps.
-                    If Me.m_Direction = 0 Then
+                    If Me.m_Direction = BS_Direction.BS_DRI_FORWARD Then
                         dMajorValue = Me.mi_XDisplayMin + i * dLogStep
                         dNextMajorValue = dMajorValue + dLogStep
                         dMajorValue = Math.Pow(10, dMajorValue)
@@ -139,7 +139,7 @@ Partial Public Class Trend
                     ' The last major tick ends the axis, so no minor ticks follow it.
                     If i < Me.m_XMajorTicNum - 1 Then
                         For j = 1 To Me.m_XMinorTicNum
-                            If Me.m_Direction = 0 Then
+                            If Me.m_Direction = BS_Direction.BS_DRI_FORWARD Then
                                 ' The offset from the major tick is the interval width divided by
                                 ' dLogStep, times the log distance. With a 100-pixel interval and
                                 ' dLogStep = 1, the value 2 lands log10(2) ≈ 0.301 of the way,
@@ -244,7 +244,7 @@ Partial Public Class Trend
                     End If
 
                     ' Direction 0 puts the minimum at the top, and the values grow downward.
-                    If Me.m_Direction = 0 Then
+                    If Me.m_Direction = BS_Direction.BS_DRI_FORWARD Then
                         dMajorValue = Me.mi_XDisplayMin + i * dLogStep
                         dNextMajorValue = dMajorValue + dLogStep
                         dMajorValue = Math.Pow(10, dMajorValue)
@@ -260,7 +260,7 @@ Partial Public Class Trend
 
                     If i < Me.m_XMajorTicNum - 1 Then
                         For j = 1 To Me.m_XMinorTicNum
-                            If Me.m_Direction = 0 Then
+                            If Me.m_Direction = BS_Direction.BS_DRI_FORWARD Then
                                 ny = CInt(npos + nRect.Height / (Me.m_XMajorTicNum - 1) / dLogStep * (MyLog10(dMajorValue + j * dMinorStep) - MyLog10(dMajorValue)))
                             Else
                                 ny = CInt(npos + nRect.Height / (Me.m_XMajorTicNum - 1) / dLogStep * (MyLog10(dMajorValue) - MyLog10(dMajorValue - j * dMinorStep)))

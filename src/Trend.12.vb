@@ -490,7 +490,7 @@ L0:
                     ' inside the clicked track. Direction 0 reverses which key goes to lower
                     ' indexes.
                     Dim Index As Integer = GetIndexByCursorX(mi_DataCursorX, 0)
-                    If m_Direction = 0 Then
+                    If m_Direction = BS_Direction.BS_DRI_FORWARD Then
                         If Index > 0 Then Index -= 1
                     Else
                         If Index < LatestBufIndex(0) Then Index += 1
@@ -500,7 +500,7 @@ L0:
                     ' When the cursor leaves the visible window, the window shifts by half its
                     ' width and is clamped to XMin..XMax. For example, display 100..200 with
                     ' the cursor below 100 gives 50..150; if XMin is 80 it gives 80..180.
-                    If m_Direction = 0 Then 'Right Side To Left Side
+                    If m_Direction = BS_Direction.BS_DRI_FORWARD Then 'Right Side To Left Side
                         If m_DataCursorX < m_XDisplayMin Then
                             XDisplaySize = m_XDisplayMax - m_XDisplayMin
                             XMin = m_XDisplayMin - XDisplaySize / 2
@@ -544,14 +544,14 @@ L0:
                 End If
                 If bCanMove Then
                     Dim Index As Integer = GetIndexByCursorX(mi_DataCursorX, 0)
-                    If m_Direction = 0 Then
+                    If m_Direction = BS_Direction.BS_DRI_FORWARD Then
                         If Index < LatestBufIndex(0) Then Index += 1
                     Else
                         If Index > 0 Then Index -= 1
                     End If
                     m_DataCursorX = mi_XDataBuf(Index, 0)
                     Dim XMin, XMax, XDisplaySize As Double
-                    If m_Direction = 0 Then 'Right Side To Left Side
+                    If m_Direction = BS_Direction.BS_DRI_FORWARD Then 'Right Side To Left Side
                         If m_DataCursorX > m_XDisplayMax Then
                             XDisplaySize = m_XDisplayMax - m_XDisplayMin
                             XMax = m_XDisplayMax + XDisplaySize / 2

@@ -36,7 +36,7 @@ Partial Public Class Trend
                                   ByVal nStopValue As Double)
         ' Static keeps this array between calls. Every element used is rewritten before each
         ' fill, so no stale corner survives.
-        Static mo_BrokenPts(3) As Drawing.Point
+        Static mo_PolyPts(3) As Drawing.Point
         Dim bLastPtBroken As Boolean
         Dim bLastInArea As Boolean ' the previous sample is inside the X display range
         Dim bCurInArea As Boolean
@@ -343,19 +343,19 @@ Partial Public Class Trend
                                 ' This is the quadrilateral between the segment and the
                                 ' baseline. It is skipped when both ends sit on the baseline,
                                 ' where it would have no area.
-                                mo_BrokenPts(0).Y = mi_LastTmpY
-                                mo_BrokenPts(0).X = mi_SetPointX
-                                mo_BrokenPts(1).Y = mi_LastTmpY
-                                mo_BrokenPts(1).X = mi_LastTmpX
-                                mo_BrokenPts(2).Y = mi_tmpY
-                                mo_BrokenPts(2).X = mi_tmpX
-                                mo_BrokenPts(3).Y = mi_tmpY
-                                mo_BrokenPts(3).X = mi_SetPointX
-                                If Not (mo_BrokenPts(1).X = mo_BrokenPts(0).X) Or Not (mo_BrokenPts(2).X = mo_BrokenPts(0).X) Then
+                                mo_PolyPts(0).Y = mi_LastTmpY
+                                mo_PolyPts(0).X = mi_SetPointX
+                                mo_PolyPts(1).Y = mi_LastTmpY
+                                mo_PolyPts(1).X = mi_LastTmpX
+                                mo_PolyPts(2).Y = mi_tmpY
+                                mo_PolyPts(2).X = mi_tmpX
+                                mo_PolyPts(3).Y = mi_tmpY
+                                mo_PolyPts(3).X = mi_SetPointX
+                                If Not (mo_PolyPts(1).X = mo_PolyPts(0).X) Or Not (mo_PolyPts(2).X = mo_PolyPts(0).X) Then
                                     If mi_PointGradientMode = PointGradientMode.NONE Then
-                                        g.FillPolygon(tmpSolidBrush, mo_BrokenPts)
+                                        g.FillPolygon(tmpSolidBrush, mo_PolyPts)
                                     Else
-                                        tmpGraphPath.AddPolygon(mo_BrokenPts)
+                                        tmpGraphPath.AddPolygon(mo_PolyPts)
                                         tmpRectangle = Rectangle.Truncate(tmpGraphPath.GetBounds)
                                         ' Mode 1 stretches the gradient rectangle across the
                                         ' whole draw area width, so neighbouring polygons
@@ -414,19 +414,19 @@ Partial Public Class Trend
                             ' baseline. This type draws no point markers.
                             If bLastPtBroken = False And mb_AreaFill = True Then
 
-                                mo_BrokenPts(0).Y = mi_LastTmpY
-                                mo_BrokenPts(0).X = mi_SetPointX
-                                mo_BrokenPts(1).Y = mo_BrokenPts(0).Y
-                                mo_BrokenPts(1).X = mi_LastTmpX
-                                mo_BrokenPts(2).Y = mi_tmpY
-                                mo_BrokenPts(2).X = mi_LastTmpX
-                                mo_BrokenPts(3).Y = mo_BrokenPts(2).Y
-                                mo_BrokenPts(3).X = mi_SetPointX
-                                If Not mo_BrokenPts(1).X = mo_BrokenPts(0).X Then
+                                mo_PolyPts(0).Y = mi_LastTmpY
+                                mo_PolyPts(0).X = mi_SetPointX
+                                mo_PolyPts(1).Y = mo_PolyPts(0).Y
+                                mo_PolyPts(1).X = mi_LastTmpX
+                                mo_PolyPts(2).Y = mi_tmpY
+                                mo_PolyPts(2).X = mi_LastTmpX
+                                mo_PolyPts(3).Y = mo_PolyPts(2).Y
+                                mo_PolyPts(3).X = mi_SetPointX
+                                If Not mo_PolyPts(1).X = mo_PolyPts(0).X Then
                                     If mi_PointGradientMode = PointGradientMode.NONE Then
-                                        g.FillPolygon(tmpSolidBrush, mo_BrokenPts)
+                                        g.FillPolygon(tmpSolidBrush, mo_PolyPts)
                                     Else
-                                        tmpGraphPath.AddPolygon(mo_BrokenPts)
+                                        tmpGraphPath.AddPolygon(mo_PolyPts)
                                         tmpRectangle = Rectangle.Truncate(tmpGraphPath.GetBounds)
                                         If mi_PointGradientMode = 1 Then
                                             tmpRectangle.X = msr_drawArea.Left
@@ -519,21 +519,21 @@ Partial Public Class Trend
 
                     Case GraphType.BAR
 
-                        mo_BrokenPts(0).Y = CInt(mi_tmpY - (mi_PointSize / 2))
+                        mo_PolyPts(0).Y = CInt(mi_tmpY - (mi_PointSize / 2))
                         ' Bar graph: a bar from the baseline to the value, mi_PointSize thick
                         ' and centred on the sample's time position. Example: mi_tmpY 100 and
                         ' size 6 give a bar from 97 to 103. Points 1 and 3 copy points 0 and
                         ' 2, so the four points hold only two opposite corners.
-                        mo_BrokenPts(0).X = mi_SetPointX
-                        mo_BrokenPts(2).Y = mo_BrokenPts(0).Y + mi_PointSize
-                        mo_BrokenPts(2).X = mi_tmpX
-                        mo_BrokenPts(1) = mo_BrokenPts(0)
-                        mo_BrokenPts(3) = mo_BrokenPts(2)
+                        mo_PolyPts(0).X = mi_SetPointX
+                        mo_PolyPts(2).Y = mo_PolyPts(0).Y + mi_PointSize
+                        mo_PolyPts(2).X = mi_tmpX
+                        mo_PolyPts(1) = mo_PolyPts(0)
+                        mo_PolyPts(3) = mo_PolyPts(2)
 
                         ' A bar of zero length, with its value on the baseline, is not drawn.
-                        If Not (mo_BrokenPts(2).X = mo_BrokenPts(0).X) Then
+                        If Not (mo_PolyPts(2).X = mo_PolyPts(0).X) Then
 
-                            tmpRectangle = GetRectByPt(mo_BrokenPts)
+                            tmpRectangle = GetRectByPt(mo_PolyPts)
                             If mi_PointGradientMode = PointGradientMode.NONE Then
                                 g.FillRectangle(tmpSolidBrush, tmpRectangle)
                                 If mi_PointBorderWidth > 0 Then
@@ -560,7 +560,7 @@ Partial Public Class Trend
                                     ' The start and end colours swap with the side of the
                                     ' baseline the bar lies on, so bars on the two sides
                                     ' mirror each other.
-                                    If mo_BrokenPts(2).X < mo_BrokenPts(0).X Then
+                                    If mo_PolyPts(2).X < mo_PolyPts(0).X Then
                                         DrawGradientPath(g, tmpGraphPath, tmpRectangle, mobj_PointFillStartColor, mobj_PointFillEndColor, mi_PointGradientMode)
                                     Else
                                         DrawGradientPath(g, tmpGraphPath, tmpRectangle, mobj_PointFillEndColor, mobj_PointFillStartColor, mi_PointGradientMode)

@@ -18,7 +18,7 @@ Partial Public Class Trend
         If m_Orientation = ScrollBarOrientation.Horizontal Then
             ' Direction 0 maps the display min from the near edge. Any other direction mirrors the
             ' axis, so the left slider shows the display max measured back from the far edge.
-            If m_Direction = 0 Then
+            If m_Direction = BS_Direction.BS_DRI_FORWARD Then
                 mi_LeftSldDblLeft = r.Left + (mi_XDisplayMin - mi_XMin) * r.Width / (mi_XMax - mi_XMin) - mi_rcLeftSld.Width / 2
                 ' The new position is kept only if the slider centre is not before the track edge
                 ' and its left edge is not negative. Otherwise the previous X stays.
@@ -40,7 +40,7 @@ Partial Public Class Trend
                 End If
             End If
         Else
-            If m_Direction = 0 Then
+            If m_Direction = BS_Direction.BS_DRI_FORWARD Then
                 ' The vertical layout uses the same mapping with Top, Bottom and Height in place
                 ' of Left, Right and Width.
                 mi_LeftSldDblTop = r.Top + r.Height * (mi_XDisplayMin - mi_XMin) / (mi_XMax - mi_XMin) - mi_rcLeftSld.Height / 2
